@@ -38,6 +38,8 @@ Partial Public Class frm_Verified
         lineaprueba = RTrim(sr.ReadLine)
         ' The header values are then taken from the array copy of the same first line.
         lineaprueba = RTrim(linesv(0))
+        strEncabezadoArchivo = linesv(0)
+        SetText(CStr(linesv.Length), lblTotalR)
         Dim aCamposPrueba = lineaprueba.Split("|"c)
 
 

@@ -501,7 +501,7 @@ Partial Public Class frm_Verified
 
         'Abre el Archivo a Comprimir
         Dim str As FileStream = File.OpenRead(pNombreFull)
-        Dim buffer(str.Length) As Byte
+        Dim buffer(str.Length - 1) As Byte
 
         'Lee el Archivo a partir del Buffer
         str.Read(buffer, 0, buffer.Length)
@@ -705,7 +705,7 @@ Partial Public Class frm_Verified
 
     Private Function Divisas(ByVal Val As Integer) As Boolean
         Dim bReturn As Boolean = True
-        If (Val > 11 And Val < 1) Then
+        If (Val > 11 Or Val < 1) Then
             bReturn = False
         End If
         Return bReturn

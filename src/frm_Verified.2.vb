@@ -28,7 +28,7 @@ Partial Public Class frm_Verified
 
         '--- Formato 606 -- Compras
 
-        If Mid(Trim(cbFormato.Text), 1, 3) = 606 Then
+        If cbFormato.Text = "" OrElse Mid(Trim(cbFormato.Text), 1, 3) = 606 Then
             If cbFormato.Text = "" Then
                 MsgBox("Debe seleccionar un formato", MsgBoxStyle.Exclamation, strNombreProject)
                 Validar_Datos = False

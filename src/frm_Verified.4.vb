@@ -901,10 +901,6 @@ Partial Public Class frm_Verified
                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Debe colocar monto(s) en la(s) casilla(s) de Servicios y/o Bienes")
                 End If
 
-                If CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) = 0 And CDoble(Formato606.MONTO_FACTURADO_BIENES) = 0 Then
-                    Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Debe colocar monto(s) en la(s) casilla(s) de Servicios y/o Bienes")
-                End If
-
                 ' A difference of up to 5 between the total and services plus goods is accepted.
                 ' With a total of 1000.00 and services of 600.00, goods of 396.00 pass (difference
                 ' 4) and 394.00 are reported (difference 6).
@@ -930,7 +926,7 @@ Partial Public Class frm_Verified
 
                 If Not String.IsNullOrEmpty(Formato606.ISR_PERCIBIDO_EN_COMPRA) Then
                     If Not NumeroValido(Formato606.ISR_PERCIBIDO_EN_COMPRA, 12, False, False) Then
-                        Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " ISR percibido en Compras:(" & Formato606.ITBIS_PERCIBIDO_COMPRAS & "), Numero NO válido")
+                        Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " ISR percibido en Compras:(" & Formato606.ISR_PERCIBIDO_EN_COMPRA & "), Numero NO válido")
                     Else
                         If CDbl(Formato606.ISR_PERCIBIDO_EN_COMPRA) > 0 Then
                             Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " ISR percibido en Compras no debe contener valores")
