@@ -30,6 +30,7 @@ Partial Public Class frm_Verified
     Dim intFormato As Integer
     Dim intPeriodo As Integer
     Dim dbAdelantoITBIS As Double
+    Dim dtInicioEjecucion As Date
 
 
     Private Const PeriodoNuevoTipo As Integer = 201805 'Este es el período donde el RNC podría ser 9 digitos, Que de lugar al tipo de dato Alfanumérico
@@ -304,12 +305,24 @@ Partial Public Class frm_Verified
 
         If y Is Nothing Then
 
+            dtInicioEjecucion = Now
+            tTiempoEjecucion.Start()
             y = New Thread(AddressOf Verified_Data)
             y.Start()
         End If
 
 #End Region
 
+    End Sub
+
+    ''' <summary>
+    ''' Shows the time the check has run; once the worker has ended or was cancelled, the last
+    ''' time stays shown and the timer stops.
+    ''' </summary>
+    Private Sub tTiempoEjecucion_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tTiempoEjecucion.Tick
+        Dim worker As Thread = y
+        lblTiempoDeEjecucion.Text = (Now - dtInicioEjecucion).ToString("hh\:mm\:ss")
+        If worker Is Nothing OrElse Not worker.IsAlive Then tTiempoEjecucion.Stop()
     End Sub
 
     Private Sub Cerrar_Thread()
