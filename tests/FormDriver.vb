@@ -62,13 +62,18 @@ Public Class FormDriver
     ''' <summary>Presses Verificar and waits until the worker thread it starts has ended.</summary>
     Public Sub Verify()
         Ctl(Of Button)("btnVerified").PerformClick()
-        Dim worker = TryCast(GetType(frm_Verified).GetField("y", Hidden).GetValue(Form), Thread)
-        Pump(Function() worker Is Nothing OrElse Not worker.IsAlive)
+        Dim started = Worker()
+        Pump(Function() started Is Nothing OrElse Not started.IsAlive)
         Application.DoEvents()
     End Sub
 
+    ''' <summary>The thread of the running check, Nothing when none runs.</summary>
+    Public Function Worker() As Thread
+        Return TryCast(GetType(frm_Verified).GetField("y", Hidden).GetValue(Form), Thread)
+    End Function
+
     Public Sub Pump(done As Func(Of Boolean))
-        Dim limit = DateTime.Now.AddSeconds(60)
+        Dim limit = DateTime.Now.AddSeconds(20)
         While Not done()
             If DateTime.Now > limit Then Throw New TimeoutException()
             Application.DoEvents()
@@ -80,6 +85,21 @@ Public Class FormDriver
     Public Function Errors() As String()
         Return Text("txtError").Split(New String() {vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
     End Function
+
+    ''' <summary>A check that found nothing: no error listed, Guardar offered.</summary>
+    Public Sub AssertClean()
+        Assert.That(Text("txtError"), [Is].Empty)
+        Assert.That(Text("lblDetalleBarra"), [Is].EqualTo("Proceso Completado"))
+        Assert.That(Shown("btnGuardar") And Not Shown("btnVerErr"), [Is].True)
+    End Sub
+
+    ''' <summary>A check that listed exactly these errors, numbered and counted, and offers Ver Errores.</summary>
+    Public Sub AssertErrors(ParamArray expected As String())
+        Assert.That(Text("txtError"), [Is].EqualTo(String.Concat(expected.Select(Function(message, index) (index + 1) & ". " & message & vbNewLine))))
+        Assert.That(Text("lblErrores"), [Is].EqualTo(expected.Length.ToString()))
+        Assert.That(Text("lblDetalleBarra"), [Is].EqualTo("Proceso Completado"))
+        Assert.That(Shown("btnVerErr") And Not Shown("btnGuardar"), [Is].True)
+    End Sub
 
     ''' <summary>
     ''' Runs the action while a timer answers the first window it opens: answer gets that window and
@@ -118,20 +138,24 @@ Public Class FormDriver
             End Function)
     End Function
 
-    ''' <summary>Runs the action and answers the file dialog it opens with the given path.</summary>
-    Public Sub AnswerFileDialog(action As Action, file As String)
-        WhenOpened(action,
+    ''' <summary>
+    ''' Runs the action and answers the file dialog it opens with the given path. Returns the file
+    ''' name the dialog offered.
+    ''' </summary>
+    Public Function AnswerFileDialog(action As Action, file As String) As String
+        Return WhenOpened(action,
             Function(dialogForm)
                 Dim dialog = dialogForm.GetType().GetField("owner", Hidden Or BindingFlags.FlattenHierarchy).GetValue(dialogForm)
-                Dim fileDialogType = GetType(FileDialog)
-                CType(fileDialogType.GetField("fileNameComboBox", Hidden).GetValue(dialog), ComboBox).Text = file
-                CType(fileDialogType.GetField("openSaveButton", Hidden).GetValue(dialog), Button).PerformClick()
-                Return file
+                Dim fileName = CType(GetType(FileDialog).GetField("fileNameComboBox", Hidden).GetValue(dialog), ComboBox)
+                Dim offered = fileName.Text
+                fileName.Text = file
+                CType(GetType(FileDialog).GetField("openSaveButton", Hidden).GetValue(dialog), Button).PerformClick()
+                Return offered
             End Function)
-    End Sub
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Form.Close()
+        If Not Form.IsDisposed Then Form.Close()
         Form.Dispose()
         Application.DoEvents()
         Directory.Delete(Folder, True)

@@ -1,21 +1,61 @@
 <TestFixture>
 Public Class Format606Tests
 
-    Public Const Rnc As String = "131000001"
-
-    ''' <summary>A clean 606 detail line of January 2024: services 1000.00 with 18% ITBIS.</summary>
-    Public Shared Function Line606(Optional ncf As String = "B0100000001", Optional services As String = "1000.00", Optional goods As String = "0.00", Optional isrPercibido As String = "") As String
-        Return String.Join("|", {"101000001", "1", "02", ncf, "", "20240115", "", services, goods, "1000.00", "180.00", "", "", "", "180.00", "", "", "", isrPercibido, "", "", "", "01"})
+    Private Shared Function Header(count As Integer) As String
+        Return "606|" & Rnc & "|202401|" & count
     End Function
 
     <Test>
     Public Sub CleanDelimitedFile_ShowsGuardar()
         Using driver As New FormDriver()
-            driver.Check("606", Rnc, "202401", "606|" & Rnc & "|202401|2", Line606(), Line606("B0100000002"))
-            Assert.That(driver.Text("txtError"), [Is].Empty)
-            Assert.That(driver.Text("lblDetalleBarra"), [Is].EqualTo("Proceso Completado"))
-            Assert.That(driver.Shown("btnGuardar"), [Is].True)
-            Assert.That(driver.Shown("btnVerErr"), [Is].False)
+            driver.Check("606", Rnc, "202401", Header(2), Line606(), Line606("B0100000002"))
+            driver.AssertClean()
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub FileWithErrors_ListsEachProblemOnce()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", Header(3), Line606(services:="0.00"), Line606("B0100000002", isrPercibido:="abc"))
+            driver.AssertErrors(
+                "Detalle:Linea:1 Debe colocar monto(s) en la(s) casilla(s) de Servicios y/o Bienes",
+                "Detalle:Linea:1 Monto Facturado (1000.00) no coincide con la sumatoria de los campos Monto Facturado en Servicios (0.00) y Monto Facturado en Bienes (0.00).",
+                "Detalle:Linea:2 ISR percibido en Compras:(abc), Numero NO válido",
+                "Encabezado:Cantidad de Registros en el Archivo:(3), NO Coincide con la Cantidad Calculada:(2).",
+                "Detalle: Total Monto Facturado (2000) no coincide con la sumatoria de los campos Monto Facturado en Servicios (1000) y Monto Facturado en Bienes (0).")
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub PeriodBefore201805_IsNotChecked()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "201804", "606|" & Rnc & "|201804|1", Line606())
+            Assert.That(driver.Text("txtError"), [Is].EqualTo("1. Para este formato solo es permitido pre validar desde el período 201805 en adelante." & vbNewLine))
+            Assert.That(driver.Shown("btnVerErr"), [Is].True)
+        End Using
+    End Sub
+
+    ''' <summary>B series from 201805, e-NCF (E) from 201901, 19-character NCF only before 201805.</summary>
+    <Test>
+    Public Sub NcfSeries_MustFitTheirDateCutOffs()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", Header(4), Line606("B0100000001", "20180430"), Line606("E310000000001", "20181215"), Line606("A010010010100000001"), Line606("E310000000002"))
+            Assert.That(driver.Errors().Where(Function(line) line.Contains("válido para este periodo")), [Is].EqualTo({
+                "1. Detalle:Linea: 1:NCF NO válido para este periodo: 202401",
+                "3. Detalle:Linea: 2:e-NCF NO válido para este periodo: 202401",
+                "5. Detalle:Linea: 3:NCF NO válido para este periodo: 202401"}))
+        End Using
+    End Sub
+
+    ''' <summary>The total may differ from services plus goods by 5; an NCF may appear once per RNC.</summary>
+    <Test>
+    Public Sub AmountToleranceAndRepeatedNcf_AreChecked()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", Header(3), Line606(services:="600.00", goods:="396.00"), Line606("B0100000002", services:="600.00", goods:="394.00"), Line606("B0100000002"))
+            driver.AssertErrors(
+                "Detalle:Linea:2 Monto Facturado (1000.00) no coincide con la sumatoria de los campos Monto Facturado en Servicios (600.00) y Monto Facturado en Bienes (394.00).",
+                "Detalle:Linea:3 El NCF:(B0100000002) Para el RNC (101000001), Esta Repetido ",
+                "Detalle: Total Monto Facturado (3000) no coincide con la sumatoria de los campos Monto Facturado en Servicios (2200) y Monto Facturado en Bienes (790).")
         End Using
     End Sub
 
