@@ -344,7 +344,9 @@ Partial Public Class frm_Verified
     End Sub
 
     Private Sub SetAtrrT(ByVal Value As Boolean, ByVal objObjeto As Object, ByVal [Property] As String)
-        If objObjeto.InvokeRequired Then
+        ' The form is asked, not the control: a hidden button has no handle yet, and Mono then
+        ' answers False on any thread, so the worker would make the button and it never paints.
+        If Me.InvokeRequired Then
 
             d2 = New SetValueCallback(AddressOf SetAtrrT)
             Me.Invoke(d2, New Object() {Value, objObjeto, [Property]})
@@ -418,6 +420,9 @@ Partial Public Class frm_Verified
     End Function
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        Cerrar_Thread()
+        ' An update the stopped worker had already sent runs now, not over the lines below.
+        Application.DoEvents()
         SetText("Proceso Cancelado", lblDetalleBarra)
         SetAtrrT(True, cbFormato, "Enabled")
         SetAtrrT(True, txtRnc, "Enabled")
@@ -427,7 +432,6 @@ Partial Public Class frm_Verified
         SetAtrrT(True, txtOpenDialog, "Enabled")
         SetAtrrT(True, btnVerified, "Enabled")
         SetAtrrT(False, btnCancel, "Enabled")
-        Cerrar_Thread()
     End Sub
 
 End Class
