@@ -81,6 +81,11 @@ Public Class FormDriver
         End While
     End Sub
 
+    Public Sub PumpFor(seconds As Double)
+        Dim later = DateTime.Now.AddSeconds(seconds)
+        Pump(Function() DateTime.Now > later)
+    End Sub
+
     ''' <summary>The numbered lines of the error box.</summary>
     Public Function Errors() As String()
         Return Text("txtError").Split(New String() {vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
@@ -91,6 +96,7 @@ Public Class FormDriver
         Assert.That(Text("txtError"), [Is].Empty)
         Assert.That(Text("lblDetalleBarra"), [Is].EqualTo("Proceso Completado"))
         Assert.That(Shown("btnGuardar") And Not Shown("btnVerErr"), [Is].True)
+        OwnedByTheWindow("btnGuardar")
     End Sub
 
     ''' <summary>A check that listed exactly these errors, numbered and counted, and offers Ver Errores.</summary>
@@ -99,6 +105,15 @@ Public Class FormDriver
         Assert.That(Text("lblErrores"), [Is].EqualTo(expected.Length.ToString()))
         Assert.That(Text("lblDetalleBarra"), [Is].EqualTo("Proceso Completado"))
         Assert.That(Shown("btnVerErr") And Not Shown("btnGuardar"), [Is].True)
+        OwnedByTheWindow("btnVerErr")
+    End Sub
+
+    ''' <summary>
+    ''' A button the worker shows must be made by the window's thread, or it is never painted and
+    ''' takes no click.
+    ''' </summary>
+    Private Sub OwnedByTheWindow(name As String)
+        Assert.That(Ctl(Of Control)(name).InvokeRequired, [Is].False, name & " was made on the worker thread")
     End Sub
 
     ''' <summary>

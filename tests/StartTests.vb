@@ -59,8 +59,7 @@ Public Class StartTests
             driver.Pump(Function() driver.Text("lblTiempoDeEjecucion") <> "...")
             Dim shown = driver.Text("lblTiempoDeEjecucion")
             Assert.That(shown, Does.Match("^00:00:0\d$"))
-            Dim later = DateTime.Now.AddSeconds(1.5)
-            driver.Pump(Function() DateTime.Now > later)
+            driver.PumpFor(1.5)
             Assert.That(driver.Text("lblTiempoDeEjecucion"), [Is].EqualTo(shown))
         End Using
     End Sub
@@ -83,6 +82,7 @@ Public Class StartTests
             Assert.That(driver.Ctl(Of Control)("txtRnc").Enabled, [Is].False)
             driver.Ctl(Of Button)("btnCancel").PerformClick()
             Assert.That(worker.Join(5000), [Is].True)
+            driver.PumpFor(0.3) ' lets through what the worker had already sent
             Assert.That(driver.Text("lblDetalleBarra"), [Is].EqualTo("Proceso Cancelado"))
             Assert.That({"cbFormato", "txtRnc", "txtPeriodo", "txtOpenDialog", "btnVerified"}.Select(Function(name) driver.Ctl(Of Control)(name).Enabled), [Is].All.True)
             Assert.That(driver.Ctl(Of Control)("btnCancel").Enabled, [Is].False)
