@@ -59,4 +59,23 @@ Public Class Format606Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The header must name 606, the typed RNC and period; one without its four fields stops the
+    ''' check before any line.
+    ''' </summary>
+    <Test>
+    Public Sub HeaderChecks_NameWhatDoesNotMatch()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", "607|131000002|202312|1", Line606())
+            Assert.That(driver.Errors().Take(3), [Is].EqualTo({
+                "1. Encabezado:Codigo Inf. en el Archivo:(607), No Corresponde al Selecionado ->606",
+                "2. Encabezado:RNC/Cédula:(131000002), NO Coincide con el Usuario Conectado",
+                "3. Encabezado:Periodo Digitado:(202401), NO coincide con el especificado en el archivo (202312)"}))
+        End Using
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", "606|" & Rnc & "|202401", Line606())
+            driver.AssertErrors("Encabezado:La Longitud del encabezado :(3), Debe Tener 4 campos ")
+        End Using
+    End Sub
+
 End Class
