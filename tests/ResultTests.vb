@@ -70,4 +70,14 @@ Public Class ResultTests
         End Using
     End Sub
 
+    ''' <summary>A 606 ZIP is named with the file's totals, in the order the summary lists them.</summary>
+    <Test>
+    Public Sub Guardar606_NamesTheZipWithTheTotals()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", "606|" & Rnc & "|202401|1", Line606())
+            Dim offered = driver.AnswerFileDialog(Sub() driver.Ctl(Of Button)("btnGuardar").PerformClick(), Path.Combine(driver.Folder, "guardado.zip"))
+            Assert.That(offered, [Is].EqualTo(Encrypt("S") & "2" & Encrypt("606") & Encrypt("1") & "." & Encrypt("5") & "3" & Encrypt("1000|180|0|180|0|0|0|0|0") & ".zip"))
+        End Using
+    End Sub
+
 End Class
