@@ -39,6 +39,7 @@ Partial Public Class frm_Verified
         ' The header values are then taken from the array copy of the same first line.
         lineaprueba = RTrim(linesv(0))
         strEncabezadoArchivo = linesv(0)
+        CantidadErrores = 0
         SetText(CStr(linesv.Length), lblTotalR)
         Dim aCamposPrueba = lineaprueba.Split("|"c)
 

@@ -27,15 +27,21 @@ Public Class Format646656Tests
         End Using
     End Sub
 
+    ''' <summary>A second check of the same file counts its errors afresh.</summary>
     <Test>
     Public Sub File656WithErrors_ListsThemAndCountsTheLines()
         Using driver As New FormDriver()
             driver.Check("656", Rnc, "202401", "656|" & Rnc & "|202401|1", Line656(), Line656(monto:="5000").Replace(Supplier, Rnc))
-            driver.AssertErrors(
-                "Detalle: Linea 2 : El RNC digitado en el encabezado no puede coincidir con el RNC digitado en el detalle",
-                "Detalle: Linea 2 : El monto de la adquisición no puede ser negativo y debe contener dos posiciones decimales, por favor verificar.",
-                "Encabezado: Cantidad de Registros en el Archivo:(1), NO Coincide con la Cantidad Calculada:(2).")
-            Assert.That(driver.Text("lblTotalR"), [Is].EqualTo("3"))
+            Dim listed = Sub()
+                             driver.AssertErrors(
+                                 "Detalle: Linea 2 : El RNC digitado en el encabezado no puede coincidir con el RNC digitado en el detalle",
+                                 "Detalle: Linea 2 : El monto de la adquisición no puede ser negativo y debe contener dos posiciones decimales, por favor verificar.",
+                                 "Encabezado: Cantidad de Registros en el Archivo:(1), NO Coincide con la Cantidad Calculada:(2).")
+                             Assert.That(driver.Text("lblTotalR"), [Is].EqualTo("3"))
+                         End Sub
+            listed()
+            driver.Verify()
+            listed()
         End Using
     End Sub
 
