@@ -21,7 +21,7 @@ Partial Public Class frm_Verified
         Dim STRAux As String = String.Empty
         plinea = 0
         Dim strValue As New Text.StringBuilder
-        Dim sr As New StreamReader(Trim(txtpath.Text))
+        Using sr As New StreamReader(Trim(txtpath.Text))
         Dim linesv As String() = File.ReadAllLines(Trim(txtpath.Text))
         Dim strtipo As String = String.Empty
         Dim strRnc As String = String.Empty
@@ -36,9 +36,10 @@ Partial Public Class frm_Verified
         ' Consuming the header through the reader leaves it positioned on the first detail line;
         ' without this read the loop below would check the header as a detail.
         lineaprueba = RTrim(sr.ReadLine)
-        ' The header values are then taken from the array copy of the same first line.
-        lineaprueba = RTrim(linesv(0))
-        strEncabezadoArchivo = linesv(0)
+        ' The header values are then taken from the array copy of the same first line; an empty
+        ' file gives an empty header.
+        lineaprueba = RTrim(linesv.FirstOrDefault())
+        strEncabezadoArchivo = linesv.FirstOrDefault()
         CantidadErrores = 0
         SetText(CStr(linesv.Length), lblTotalR)
         Dim aCamposPrueba = lineaprueba.Split("|"c)
@@ -76,15 +77,15 @@ Partial Public Class frm_Verified
             plinea = plinea + 1
             lineaprueba = RTrim(sr.ReadLine)
             aCampos = lineaprueba.Split("|"c)
-            If aCampos.Length = 0 Then
+            If aCampos.Length < 9 Then
                 Msg("Detalle:" + CStr(plinea - 1) + ":El archivo no contiene información.")
                 Continue While
             End If
 
             Dim detalle As New DetailEnvios.SFormato656
 
-            ' Fields 0 to 8 are read by position, so each detail line needs at least nine
-            ' pipe-separated fields; any extra fields are ignored.
+            ' Fields 0 to 8 are read by position, so a line with fewer than nine pipe-separated
+            ' fields, such as a blank one, was reported above; any extra fields are ignored.
             detalle.rnc_cedula_Id = aCampos(0).Trim()
             detalle.Tipo_Id = aCampos(1).Trim()
             detalle.Partida_Arancelaria = aCampos(2).Trim()
@@ -188,6 +189,7 @@ Partial Public Class frm_Verified
         If plinea <> strcantidad Then
             Msg("Encabezado: Cantidad de Registros en el Archivo:(" & strcantidad & "), NO Coincide con la Cantidad Calculada:(" & CStr(plinea) & ").")
         End If
+        End Using
 
 
     End Function

@@ -31,6 +31,7 @@ Partial Public Class frm_Verified
         'quitar espacios
         pRncPrincipal = pRncPrincipal.Trim()
         pRncReportado = pRncReportado.Trim()
+        pNCF1 = pNCF1.Trim()
 
         'arreglos para la validacion de Ncfs
         If pFormulario = "610" Then
@@ -48,7 +49,7 @@ Partial Public Class frm_Verified
 
 
         ''VALIDACION DE NCF
-        If pNCF1.Trim.Substring(0, 1).ToUpper = "B" Then
+        If Mid(pNCF1, 1, 1).ToUpper = "B" Then
             ' Returns True on every failure path, with MSG holding the text to show. False means
             ' the NCF passed.
             If pNCF1.Trim.Length <> 11 Then
@@ -64,7 +65,7 @@ Partial Public Class frm_Verified
                     Return True
                 End If
             End If
-        ElseIf pNCF1.Trim.Substring(0, 1).ToUpper = "E" Then
+        ElseIf Mid(pNCF1, 1, 1).ToUpper = "E" Then
             If pNCF1.Trim.Length <> 13 Then
                 MSG = "e-NCF Invalido !"
                 Return True
@@ -304,8 +305,8 @@ Partial Public Class frm_Verified
 
         Dim strNew As String = Trim(strRnc)
 
-        ' Accepts 9 to 11 numeric characters. An 11-character value of all zeros is rejected.
-        If strNew.Length < 9 Or IsNumeric(strNew) = False Or strNew.Length > 11 Then
+        ' Accepts 9 or 11 numeric characters. An 11-character value of all zeros is rejected.
+        If strNew.Length < 9 Or IsNumeric(strNew) = False Or strNew.Length > 11 Or strNew.Length = 10 Then
             Return False
         Else
 
@@ -384,7 +385,7 @@ Partial Public Class frm_Verified
         pNumero = Trim(pNumero)
         ' The last-character check rejects values ending in a sign or decimal point that IsNumeric
         ' would still accept. The comma check rejects thousands separators.
-        Dim strNumero As String = pNumero.Trim().Substring(Len(pNumero) - 1, 1)
+        Dim strNumero As String = Strings.Right(pNumero, 1)
         If Not IsNumeric(pNumero) Or (Not Len(Trim(pNumero)) = plongitud) Or Not IsNumeric(strNumero) Or pNumero.IndexOf(",") > -1 Then
             Return False
         Else
@@ -684,12 +685,12 @@ Partial Public Class frm_Verified
         ' With validaLength, text longer than 11 characters whose numeric value is below 1 is
         ' rejected before the character check.
         If validaLength Then
-            If strIn.Length > 11 AndAlso CDbl(strIn.Trim) < 1 Then
+            If strIn.Length > 11 AndAlso CDoble(strIn.Trim) < 1 Then
                 Return False
             End If
         End If
         ' Returns False if any character from this class appears anywhere in the string.
-        If System.Text.RegularExpressions.Regex.IsMatch(strIn, "[(,)\(-)\(@)\(!)\(#)\($)\(%)\(^)\(&)\(*)\())\(()\(:)\(?)\(<)\(>)\(|)]") Then
+        If System.Text.RegularExpressions.Regex.IsMatch(strIn, "[(,)\(\-)\(@)\(!)\(#)\($)\(%)\(^)\(&)\(*)\())\(()\(:)\(?)\(<)\(>)\(|)]") Then
             Return False
         End If
         Return True
@@ -697,7 +698,7 @@ Partial Public Class frm_Verified
 
     Private Function RazonSocial(ByVal Val As Integer) As Boolean
         Dim bReturn As Boolean = True
-        If Len(Val) > 45 And Len(Val) <= 0 Then
+        If Val > 45 Or Val <= 0 Then
             bReturn = False
         End If
         Return bReturn

@@ -304,9 +304,9 @@ Partial Public Class frm_Verified
         ' Runs only when no check above has exited, so intPeriodo is set only for input that
         ' passed validation.
         If Mid(Trim(cbFormato.Text), 1, 3) = 612 Or Mid(Trim(cbFormato.Text), 1, 3) = 613 Then
-            ' A 612 or 613 range that starts in month 01 and ends in month 12 is reported as a
+            ' A 612 or 613 range from month 01 to month 12 of the same year is reported as a
             ' whole year. For example, Desde 201801 and Hasta 201812 give intPeriodo = 2018.
-            If txtPeriodo.Text = Mid(txtPeriodo.Text, 1, 4) & "01" And txtPeriodoHasta.Text = Mid(txtPeriodoHasta.Text, 1, 4) & "12" Then
+            If txtPeriodo.Text = Mid(txtPeriodo.Text, 1, 4) & "01" And txtPeriodoHasta.Text = Mid(txtPeriodo.Text, 1, 4) & "12" Then
                 ' The year comes from the Desde box.
                 intPeriodo = Mid(txtPeriodo.Text, 1, 4)
             Else

@@ -17,6 +17,7 @@ Partial Public Class frm_Verified
         lineaActual = System.IO.File.ReadAllLines(Trim(txtpath.Text))
         strPath = txtpath.Text
         Dim file = New System.IO.StreamReader(Trim(txtpath.Text))
+        file.Close()
         Dim FacDetails(20) As String
         Dim strEncabezado As String
         Dim strCodEncabez As String
@@ -58,7 +59,7 @@ Partial Public Class frm_Verified
         If Not NumeroValido(strMontotot, 16) Then Msg("Encabezado:Total Monto Facturado:(" & strMontotot & "), NO es un numero válido")
         ' The header total is compared exactly with T3, while the computed totals further down
         ' allow a margin.
-        If pValidaTotales = True And CDbl(strMontotot) <> T3 Then Msg("Encabezado:Total Monto Facturado Digitado:(" & T3 & "), NO conicide con el especificado en el archivo (" & strMontotot & ")")
+        If pValidaTotales = True AndAlso CDoble(strMontotot) <> T3 Then Msg("Encabezado:Total Monto Facturado Digitado:(" & T3 & "), NO conicide con el especificado en el archivo (" & strMontotot & ")")
         If fPeriodo <> Periodo Then Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO conincide con el especificado en el archivo (" & fPeriodo & ")")
         If CDbl(Periodo) < 200701 Then Msg("Encabezado:Periodo Digitado:(" & Periodo & "), Debe ser mayor o igual al 200701")
         For i As Integer = 1 To lineaActual.Length - 1 Step +1
@@ -70,9 +71,10 @@ Partial Public Class frm_Verified
             Me.SetText("Verificando Errores " & CInt(100 * (plinea) / lineaActual.Length) & "%", lblDetalleBarra)
             strEncabezado = RTrim(lineaActual(i))
             ' Lengths are taken after trailing spaces are removed, and every detail line must be
-            ' exactly 104 characters. The first blank line ends the scan. Decrementing plinea
-            ' keeps that blank line out of the record count compared at the end.
-            If strEncabezado.Length <> 104 Then
+            ' exactly 104 characters, or 116 when it carries the income tax retention. The first
+            ' blank line ends the scan. Decrementing plinea keeps that blank line out of the
+            ' record count compared at the end.
+            If strEncabezado.Length <> 104 AndAlso strEncabezado.Length <> 116 Then
                 If Len(strEncabezado) > 0 Then
                     Msg("Detalle:Linea: " & plinea & ":la cantidad de caracteres:(" & Len(strEncabezado) & "), No es la Requerida : 104 " & Len(strEncabezado))
                 Else
@@ -108,7 +110,7 @@ Partial Public Class frm_Verified
                 ' PeriodoNuevaTipoNCF. An NCF starting with "B" needs a month at or after it; any
                 ' other NCF needs a month before it. Example: date 20180430 gives 201804, which is
                 ' below 201805, so a "B" NCF is reported.
-                If FacDetails(3).Substring(0, 1).ToUpper = "B" Then
+                If Mid(FacDetails(3), 1, 1).ToUpper = "B" Then
                     If Convert.ToInt64(FacDetails(5).Substring(0, 6)) < PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                 Else
                     If Convert.ToInt64(FacDetails(5).Substring(0, 6)) >= PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
@@ -131,14 +133,14 @@ Partial Public Class frm_Verified
                                 If Valida_CaracEspe(FacDetails(0), False) = False Then Msg("Detalle:Linea: " & plinea & ":El Pasaporte: (" & FacDetails(0) & "), es invalido")
                             End If
                             If Valida_Caracteres(FacDetails(3)) Then
-                                If FacDetails(3).Substring(0, 1).ToUpper = "B" Then
+                                If Mid(FacDetails(3), 1, 1).ToUpper = "B" Then
                                     ' An NCF of type 2 is reported as invalid on this purchases
                                     ' file.
                                     If FacDetails(3).Substring(1, 2) = 2 Then Msg("Detalle:Linea: " & plinea & ":NCF: (" & FacDetails(3) & "), NO es válido ")
                                     ' Types 3 and 4 modify another document. When that document is
                                     ' given, it may not itself be of type 3, 4 or 13.
                                     If FacDetails(3).Substring(1, 2) = 3 Or FacDetails(3).Substring(1, 2) = 4 Then
-                                        If FacDetails(4).Substring(0, 1).ToUpper = "B" Then
+                                        If Mid(FacDetails(4), 1, 1).ToUpper = "B" Then
                                             If FacDetails(4).Trim <> String.Empty Then
                                                 If Valida_Caracteres(FacDetails(4)) Then
                                                     If FacDetails(4).Substring(1, 2) = 2 Then Msg("Detalle:Linea: " & plinea & ":NCF: (" & FacDetails(4) & "), NO es válido ")
@@ -168,7 +170,7 @@ Partial Public Class frm_Verified
                                                     ' For a modified document that does not start with
                                                     ' "B", the payment date's yyyyMM must be before
                                                     ' PeriodoNuevaTipoNCF.
-                                                    If Convert.ToInt64(FacDetails(6).Substring(0, 6)) >= PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
+                                                    If Val(FacDetails(6).Substring(0, 6)) >= PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                                                 End If
                                             End If
                                         End If
@@ -231,7 +233,7 @@ Partial Public Class frm_Verified
                     '########################  INICIO CORRECCION #################################################################################
                     '############### CORRECCION  PARA EL ITBIS FACTURADO POR NOTA DE CREDITO 
                     If FacDetails(5).Substring(0, 6) = fPeriodo Then
-                        If FacDetails(3).Substring(0, 1).ToUpper = "B" Then
+                        If Mid(FacDetails(3), 1, 1).ToUpper = "B" Then
                             ' For an NCF starting with "B", the receipt type sits in characters
                             ' 1-2; otherwise it sits in characters 9-10. Type 4 is booked as a
                             ' credit note and subtracts its ITBIS and retained ITBIS. Example:
@@ -247,7 +249,7 @@ Partial Public Class frm_Verified
                                 dbTotalITBIS += FacDetails(7)
                             End If
                         Else
-                            If FacDetails(3).Substring(9, 2) = 4 Then
+                            If Val(Mid(FacDetails(3), 10, 2)) = 4 Then
                                 Dim dbValor As Double = Val(FacDetails(7)) * (-1)
                                 dbItbisFacturado += dbValor
                                 dbTotalITBIS += dbValor
@@ -267,7 +269,7 @@ Partial Public Class frm_Verified
                 If NumeroValido(FacDetails(8), 12) = False Then
                     Msg("Detalle:Linea:" & plinea & "ITBIS Retenido:(" & FacDetails(8) & "), Numero NO válido")
                 Else
-                    If FacDetails(3).Substring(0, 1).ToUpper = "B" Then
+                    If Mid(FacDetails(3), 1, 1).ToUpper = "B" Then
                         If FacDetails(3).Substring(1, 2) <> 4 Then
                             ' Retained ITBIS from lines that are not type 4 is added whatever the
                             ' receipt month. Type 4 lines only subtract it, and only within the
@@ -275,30 +277,30 @@ Partial Public Class frm_Verified
                             dbTotalRetenido += FacDetails(8)
                         End If
                     Else
-                        If FacDetails(3).Substring(9, 2) <> 4 Then
+                        If Val(Mid(FacDetails(3), 10, 2)) <> 4 Then
                             dbTotalRetenido += FacDetails(8)
                         End If
                     End If
                 End If
-                ' Any retained ITBIS requires a payment date.
-                If CDoble(FacDetails(8)) > 0 And FacDetails(6).Trim.Length = 0 Then Msg("Detalle:Linea:" & plinea & " Si tiene ITBIS Retenido debe Especificar la Fecha de Pago")
+                ' Any retained ITBIS requires a payment date; one made only of zeros counts as absent.
+                If CDoble(FacDetails(8)) > 0 And FacDetails(6).Replace("0", "").Trim.Length = 0 Then Msg("Detalle:Linea:" & plinea & " Si tiene ITBIS Retenido debe Especificar la Fecha de Pago")
                 If NumeroValido(FacDetails(9), 12) = False Then
                     Msg("Detalle:Linea:" & plinea & " Monto Facturado:(" & FacDetails(9) & "), Numero NO válido")
                 Else
-                    If FacDetails(3).Substring(0, 1).ToUpper = "B" Then
+                    If Mid(FacDetails(3), 1, 1).ToUpper = "B" Then
                         If FacDetails(3).Substring(1, 2) <> 4 Then
                             ' Amounts billed on type 4 lines never count toward the billed total,
                             ' neither added nor subtracted.
                             dbTotalFacturado += FacDetails(9)
                         End If
                     Else
-                        If FacDetails(3).Substring(9, 2) <> 4 Then
+                        If Val(Mid(FacDetails(3), 10, 2)) <> 4 Then
                             dbTotalFacturado += FacDetails(9)
                         End If
                     End If
                 End If
                 If CDoble(FacDetails(7)) > CDoble(FacDetails(9)) Then Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & FacDetails(7) & "), NO Puede ser Mayor que el Monto Facturado (" & FacDetails(9) & ") ")
-                If ConvierteFecha(FacDetails(5), "yyyymmdd").ToShortDateString < FechaInicio Then
+                If FechaValida(FacDetails(5)) AndAlso ConvierteFecha(FacDetails(5), "yyyymmdd").ToShortDateString < FechaInicio Then
                     ' The cap on billed ITBIS is 16% for receipts dated before FechaInicio and 18%
                     ' from then on, with 0.55 of slack. Example: an amount of 1000.00 gives a cap
                     ' of 180.00, so ITBIS of 180.50 passes and 180.60 is reported.
@@ -332,7 +334,7 @@ Partial Public Class frm_Verified
         Next
         ' plinea counts every detail line scanned, including lines of the wrong length, but not
         ' the blank line that ends the scan. That count must equal the count in the header.
-        If plinea <> CDbl(strCantidad) Then Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strCantidad & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
+        If plinea <> Val(strCantidad) Then Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strCantidad & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
         If pValidaTotales Then
             '''''''validar totales''''''''''''''
             If Math.Abs(T1 - Math.Round(dbTotalITBIS, 2)) > 5 Then Msg("Encabezado:Total ITBIS Facturado Digitado:(" & T1 & "), NO conicide con el calculado (" & dbTotalITBIS & ")")

@@ -42,6 +42,7 @@ Partial Public Class frm_Verified
         strPath = Me.txtpath.Text
 
         Dim fsr1 As New StreamReader(Trim(Me.txtpath.Text))
+        fsr1.Close()
 
         Dim intNumMaxColumnas As Integer = 23
 
@@ -74,10 +75,10 @@ Partial Public Class frm_Verified
 
         SetText(CStr(strRegistros.Length), Me.lblTotalR)
 
-        strLineaReportada = RTrim(strRegistros(0))
+        strLineaReportada = RTrim(strRegistros.FirstOrDefault())
 
         'TOMA EL PRIMER REGISTRO DE 'ENCABEZADO'
-        strEncabezadoArchivo = strRegistros(0)
+        strEncabezadoArchivo = strRegistros.FirstOrDefault()
 
         VDatos = strLineaReportada.Split("|"c)
 
@@ -352,7 +353,7 @@ Partial Public Class frm_Verified
                                 If Formato606.NCF.Substring(0, 1).ToUpper() = "B" Then
                                     ' For a "B" NCF the type is the two characters after the
                                     ' prefix, so "B0100000001" gives 1.
-                                    Formato606.TIPO_COMPROBANTE = CType(Formato606.NCF.Substring(1, 2), Integer)
+                                    Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 2, 2)), Integer)
                                     If Not String.IsNullOrEmpty(Formato606.NCF_MODIFICADO) Then
                                         If ValidaNCF(strErr2.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
                                             Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & Replace(strMsgNCF, "NCF", "NCF MODIFICADO"))
@@ -436,7 +437,7 @@ Partial Public Class frm_Verified
                                         ' For an e-NCF the type also follows the prefix, so
                                         ' "E310000000001" gives 31. An e-NCF shorter than 13
                                         ' characters is reported.
-                                        Formato606.TIPO_COMPROBANTE = CType(Formato606.NCF.Substring(1, 2), Integer)
+                                        Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 2, 2)), Integer)
 
                                         If Formato606.NCF.Length < 13 Then
                                             Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "Estructura de e-NCF no válido")
@@ -548,7 +549,7 @@ Partial Public Class frm_Verified
                                         ' For an NCF that starts with neither "B" nor "E", the
                                         ' voucher type is read from characters 9 and 10, not from
                                         ' characters 1 and 2.
-                                        Formato606.TIPO_COMPROBANTE = CType(Formato606.NCF.Substring(9, 2), Integer)
+                                        Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 10, 2)), Integer)
 
                                         If (Formato606.NCF_MODIFICADO.Trim > "") Then
 
@@ -579,12 +580,12 @@ Partial Public Class frm_Verified
                                                 Else
 
                                                 End If
-                                            Else
-                                                Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "Tipo de Comprobante Modificado o Factura, NO puede estar en blanco")
                                             End If
                                             If ValidaTIPONCF(Formato606.NCF_MODIFICADO.Substring(9, 2)) = False Then
                                                 Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "Tipo de Comprobante Modificado: (" & Formato606.NCF_MODIFICADO & "), NO es válido ")
                                             End If
+                                        ElseIf (Formato606.TIPO_COMPROBANTE = 3 Or Formato606.TIPO_COMPROBANTE = 4) Then
+                                            Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "Tipo de Comprobante Modificado o Factura, NO puede estar en blanco")
                                         End If
                                     End If
                                 End If
@@ -748,7 +749,7 @@ Partial Public Class frm_Verified
                             ' The non-zero retention amount is required only for periods up to and
                             ' including 202606. Later periods are handled by the check after the
                             ' retention-type checks.
-                            If CDbl(strErr3) <= 202606 AndAlso CDoble(Formato606.MONTO_RETENCION_RENTA) = 0 Then
+                            If CDoble(strErr3) <= 202606 AndAlso CDoble(Formato606.MONTO_RETENCION_RENTA) = 0 Then
                                 Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Retención Renta debe contener un valor mayor a 0.00")
                             End If
 
@@ -798,7 +799,7 @@ Partial Public Class frm_Verified
                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Retencion Renta debe incluir el Tipo Retención en ISR.")
                 End If
 
-                If CDbl(strErr3) > 202606 Then
+                If CDoble(strErr3) > 202606 Then
 
                     ' For periods after 202606 a retention type with no retention amount is
                     ' reported. The one exception is type 7 on an e-NCF of type 45 that has a
@@ -1027,7 +1028,7 @@ Partial Public Class frm_Verified
                             Msg($"Detalle: Linea: {plinea} Monto Facturado en Bienes ({Formato606.MONTO_FACTURADO_BIENES}) no puede ser cero (0) para este tipo de retención.")
                         End If
 
-                        If (CDbl(strErr3) < 202506) Then
+                        If (CDoble(strErr3) < 202506) Then
                             Msg($"Detalle: Linea: {plinea} El tipo de retención indicado no es válido para este periodo ({strErr3}).")
                         End If
 
@@ -1214,7 +1215,7 @@ Partial Public Class frm_Verified
 
         ' plinea counts only the detail lines read before the first empty line. A trailing blank
         ' line therefore does not break the match with the header count.
-        If Not Me.plinea = CDbl(strErr4) Then
+        If Not Me.plinea = Val(strErr4) Then
             Msg("Encabezado:" & "Cantidad de Registros en el Archivo:(" & strErr4 & _
                 "), NO Coincide con la Cantidad Calculada:" & "(" & CStr(Me.plinea) & ").")
         End If
@@ -1251,7 +1252,7 @@ Partial Public Class frm_Verified
                 .ITBIS_SUJETO_PROPORCION = dItbisProporcionL
                 .ITBIS_PERCIBIDO_COMPRAS = dItbisPercibidoCom
                 .ISR_PERCIBIDO_COMPRAS = dIsrPercibidoCom
-                .PERIODO = CInt(strErr3)
+                .PERIODO = CDoble(strErr3)
                 .RNC = strErr2
             End With
         End If

@@ -53,8 +53,8 @@ Partial Public Class frm_Verified
 
         ' RTrim keeps trailing spaces from affecting the length check, while strEncabezadoArchivo
         ' keeps the raw line.
-        Encabezado = RTrim(sr(0))
-        strEncabezadoArchivo = sr(0)
+        Encabezado = RTrim(sr.FirstOrDefault())
+        strEncabezadoArchivo = sr.FirstOrDefault()
 
         ' The header layout depends on the entered period. From 201501 on it is 48 characters with
         ' a yyyyMM period. Before that it is 46 characters with a yyyy year, so the count and
@@ -182,7 +182,7 @@ Partial Public Class frm_Verified
                         'Validar que exista el tipo de Indentificacion 1,2,3
                         If T_Identif(CInt(Arr(1)), False) Then
                             'Validar Tipo de NCF
-                            If CDbl(Arr(2).Substring(9, 2)) = 3 Or CDbl(Arr(2).Substring(9, 2)) = 4 Then
+                            If CDoble(Arr(2).Substring(9, 2)) = 3 Or CDoble(Arr(2).Substring(9, 2)) = 4 Then
                                 If Arr(3) > "" Then
                                     If Valida_Caracteres(Arr(3)) Then
                                         If CDbl(Arr(3).Substring(9, 2)) = 1 Or CDbl(Arr(3).Substring(9, 2)) = 2 Or CDbl(Arr(3).Substring(9, 2)) = 12 _
@@ -244,7 +244,7 @@ Partial Public Class frm_Verified
                                     End If
 
                                     ' Type 12 receipts must carry the reporter's own RNC/Cédula.
-                                    If CDbl(Arr(2).Substring(9, 2)) = 12 Then
+                                    If CDoble(Arr(2).Substring(9, 2)) = 12 Then
                                         If Not Trim(Arr(0)) = Trim(RncEmisor) Then
                                             Msg("Detalle:Linea: " & plinea & ":Rnc/Cédula (" & Arr(0) & "), NO es válido. Debe ser el Rnc/Cédula de quien reporta para este tipo de comprobante ")
                                         End If
@@ -253,8 +253,8 @@ Partial Public Class frm_Verified
                                     ' For other identification types, NCF type 02 is accepted
                                     ' without a message, and type 14 requires identification type
                                     ' 3. Every other NCF type is reported.
-                                    If Not CDbl(Arr(2).Substring(9, 2)) = 2 Then
-                                        If CDbl(Arr(2).Substring(9, 2)) = 14 Then
+                                    If Not CDoble(Arr(2).Substring(9, 2)) = 2 Then
+                                        If CDoble(Arr(2).Substring(9, 2)) = 14 Then
                                             If Not CDbl(Trim(Arr(1))) = 3 Then
                                                 Msg("Detalle:Linea: " & plinea & ": Tipo de Identificación (" & Arr(1) & "), no es válido para el Tipo de Comprobante (14)")
                                             End If
@@ -312,7 +312,7 @@ Partial Public Class frm_Verified
                     If Numero_Negativo(CDbl(Arr(5))) Then
                         ' Type 04 amounts are subtracted and all other types are added. For
                         ' example, a type 01 line of 100 and a type 04 line of 30 total 70.
-                        If CDbl(Arr(2).Substring(9, 2)) = 4 Then
+                        If CDoble(Arr(2).Substring(9, 2)) = 4 Then
                             TotalItbis = TotalItbis - CDbl(Arr(5))
                         Else
                             TotalItbis = TotalItbis + CDbl(Arr(5))
@@ -330,7 +330,7 @@ Partial Public Class frm_Verified
                     ' A type 12 amount that fails Numero_Negativo is not reported as negative
                     ' here. It is added to the total when the line carries the reporter's
                     ' RNC/Cédula, and otherwise reported as having the wrong RNC.
-                    If Not Numero_Negativo(CDbl(Arr(6))) And CDbl(Arr(2).Substring(9, 2)) = 12 Then
+                    If Not Numero_Negativo(CDbl(Arr(6))) And CDoble(Arr(2).Substring(9, 2)) = 12 Then
                         If Trim(Arr(0)) = Trim(RncEmisor) Then
                             TotaMonto = TotaMonto + CDbl(Arr(6))
                         Else
@@ -338,7 +338,7 @@ Partial Public Class frm_Verified
                         End If
                     Else
                         If Numero_Negativo(CDbl(Arr(6))) Then
-                            If CDbl(Arr(2).Substring(9, 2)) = 4 Then
+                            If CDoble(Arr(2).Substring(9, 2)) = 4 Then
                                 TotaMonto = TotaMonto - CDbl(Arr(6))
                             Else
                                 TotaMonto = TotaMonto + CDbl(Arr(6))
@@ -351,8 +351,8 @@ Partial Public Class frm_Verified
 
                 If NumeroValido(Arr(6), 12) Then
                     ' For type 12 lines from the reporter, any positive ITBIS is reported.
-                    If CDbl(Arr(2).Substring(9, 2)) = 12 And Trim(Arr(0)) = RncEmisor Then
-                        If CDbl(Arr(5).Trim) > 0 Then
+                    If CDoble(Arr(2).Substring(9, 2)) = 12 And Trim(Arr(0)) = Trim(RncEmisor) Then
+                        If CDoble(Arr(5)) > 0 Then
                             Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & Arr(5) & "), NO es válido si el Monto Facturado es negativo")
                         End If
                     Else
@@ -362,7 +362,7 @@ Partial Public Class frm_Verified
                             ' For receipts dated before 2013, ITBIS may exceed 16% of the amount
                             ' by at most 0.55. For example, with an amount of 1000.00, an ITBIS of
                             ' 160.50 passes and 160.60 is reported.
-                            If CDate(ConvierteFecha(Arr(4), "yyyymmdd").ToShortDateString) < Fecha_Limite2012 Then
+                            If FechaValida(Arr(4)) AndAlso CDate(ConvierteFecha(Arr(4), "yyyymmdd").ToShortDateString) < Fecha_Limite2012 Then
 
                                 If CDoble(Arr(5)) > Round(CDoble(Arr(6)) * 0.16, 2) And Math.Abs(CDoble(Arr(5)) - Round(CDoble(Arr(6)) * 0.16, 2)) > 0.55 Then
                                     Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & Arr(5) & "), NO Puede ser Mayor que el 16 % del Monto Facturado (" & Arr(6) & ") ")
@@ -393,7 +393,7 @@ Partial Public Class frm_Verified
 
         ' The header count is compared with every non-blank detail line before the first blank
         ' one, including malformed lines.
-        If Not plinea = CDbl(CantidadReg) Then
+        If Not plinea = Val(CantidadReg) Then
             Msg("Encabezado:Cantidad de Registros en el Archivo:(" & CantidadReg & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
         End If
 

@@ -57,9 +57,9 @@ Partial Public Class frm_Verified
         CantidadErrores = 0
         '
         SetText(CStr(arrFileData.Length), lblTotalR)
-        ' The first line is always taken as the header, so the file must have at least one line.
-        Registro = RTrim(arrFileData(0))
-        strEncabezadoArchivo = arrFileData(0)
+        ' The first line is always taken as the header; an empty file gives an empty header.
+        Registro = RTrim(arrFileData.FirstOrDefault())
+        strEncabezadoArchivo = arrFileData.FirstOrDefault()
         Dim NCFModificado As Integer
         Dim arrEncabezado() As String = Registro.Split("|")
         ' The header must have exactly four pipe-separated fields. Otherwise every other check,
@@ -125,7 +125,7 @@ Partial Public Class frm_Verified
             If PrPeriodoXML <> Periodo Then
                 Msg("Encabezado:Periodo Digitado:(" + Periodo + "), NO coincide con el especificado en el archivo (" + PrPeriodoXML + ")")
             End If
-            If Periodo < 2007 Then
+            If Mid(Periodo, 1, 4) < 2007 Then
                 Msg("Encabezado:Periodo Digitado:(" + Periodo + "), Debe ser mayor o igual al 2007")
             End If
             'valida que el archivo no este en cero
@@ -171,8 +171,8 @@ Partial Public Class frm_Verified
                     If Len(Registro) > 0 Then
                         Msg("Detalle:Linea: " & plinea & ":la cantidad de campos enviados:(" + CStr(PrDetalleSep.Length) + "), No es la Requerida : " & CStr(CANT_CAMPOS_607))
                     Else
-                        ' DetalleVacio is never cleared. After one blank line, every later
-                        ' complete line also reports "El archivo no contiene información."
+                        ' After a blank line, the next complete line reports "El archivo no
+                        ' contiene información." once.
                         DetalleVacio = True
                     End If
                 Else
@@ -203,7 +203,7 @@ Partial Public Class frm_Verified
                     '
                     If DetalleVacio Then
                         Msg("Detalle:" & (plinea - 1) & ":El archivo no contiene información.")
-                        '
+                        DetalleVacio = False
                     End If
                     'grupo1 campos con validaciones numericas.
                     'ncf
@@ -246,12 +246,12 @@ Partial Public Class frm_Verified
                         'obtengo el tipo de comprobante
                         If NFormato607.NCF.Substring(0, 1).ToUpper = "B" Then
                             ' B-series NCF: the type is the two characters after the "B", for
-                            ' example "B01..." gives "01". Any other NCF takes characters 9-10, so
-                            ' it must be at least 11 characters long. The type is kept as text and
-                            ' compared with whole numbers later, so "01" equals 1.
-                            NFormato607.TIPO_COMPROBANTE = NFormato607.NCF.Substring(1, 2)
+                            ' example "B01..." gives 1. Any other NCF takes characters 9-10. An NCF
+                            ' too short or not numeric there, already reported by ValidaNCF, gives
+                            ' type 0.
+                            NFormato607.TIPO_COMPROBANTE = Val(Mid(NFormato607.NCF, 2, 2))
                         Else
-                            NFormato607.TIPO_COMPROBANTE = NFormato607.NCF.Substring(9, 2)
+                            NFormato607.TIPO_COMPROBANTE = Val(Mid(NFormato607.NCF, 10, 2))
                         End If
                         NCFModificado = 0
                         ' NCFModificado holds the type of the modified voucher. It is 0 unless the
@@ -259,14 +259,14 @@ Partial Public Class frm_Verified
                         If NFormato607.TIPO_COMPROBANTE = 3 Or NFormato607.TIPO_COMPROBANTE = 4 Then
                             If NFormato607.NCF_MODIFICADO <> String.Empty Then
                                 If NFormato607.NCF_MODIFICADO.Substring(0, 1).ToUpper = "B" Then
-                                    NCFModificado = NFormato607.NCF_MODIFICADO.Substring(1, 2)
+                                    NCFModificado = Val(Mid(NFormato607.NCF_MODIFICADO, 2, 2))
                                 Else
-                                    NCFModificado = NFormato607.NCF_MODIFICADO.Substring(9, 2)
+                                    NCFModificado = Val(Mid(NFormato607.NCF_MODIFICADO, 10, 2))
                                 End If
                             End If
                         End If
                         'valida consumidor final 250,000.00
-                        If NCFModificado = 2 And CDbl(NFormato607.MONTO_FACTURADO) < PrMontoDeclarado And NFormato607.TIPO_IDENTFICACION = String.Empty Then
+                        If NCFModificado = 2 And CDoble(NFormato607.MONTO_FACTURADO) < PrMontoDeclarado And NFormato607.TIPO_IDENTFICACION = String.Empty Then
                             NFormato607.TIPO_IDENTFICACION = 0
                         Else
                             'validar el tipo de identificacion
@@ -280,15 +280,15 @@ Partial Public Class frm_Verified
                         If NumeroValido(NFormato607.TIPO_IDENTFICACION, 1, False, False) Then
                             'obtengo el tipo de comprobante
                             If NFormato607.NCF.Substring(0, 1).ToUpper = "B" Then
-                                NFormato607.TIPO_COMPROBANTE = NFormato607.NCF.Substring(1, 2)
+                                NFormato607.TIPO_COMPROBANTE = Val(Mid(NFormato607.NCF, 2, 2))
                             Else
-                                NFormato607.TIPO_COMPROBANTE = NFormato607.NCF.Substring(9, 2)
+                                NFormato607.TIPO_COMPROBANTE = Val(Mid(NFormato607.NCF, 10, 2))
                             End If
                             ' Type 2 lines below the threshold are reported, because only lines at
                             ' or above it are expected. Lines at or above it need the consumer's
                             ' RNC and are added to D607's _MAYOR totals.
                             If NFormato607.TIPO_COMPROBANTE = 2 Then
-                                If CDbl(NFormato607.MONTO_FACTURADO) < PrMontoDeclarado Then
+                                If CDoble(NFormato607.MONTO_FACTURADO) < PrMontoDeclarado Then
                                     If Periodo >= PrNuevoPeriodo Then
                                         Msg("Detalle:Linea: " & plinea & ":Éste formato sólo requiere del detalle de los NCF's de Facturas de Consumo con montos iguales o mayores de RD$250,000.00")
                                     Else
@@ -441,7 +441,7 @@ Partial Public Class frm_Verified
                             Else
                                 ' Non-B path. Modified NCFs must be 19 characters long and of type
                                 ' 1, 2, 12, 14 or 15.
-                                NFormato607.TIPO_COMPROBANTE = NFormato607.NCF.Substring(9, 2)
+                                NFormato607.TIPO_COMPROBANTE = Val(Mid(NFormato607.NCF, 10, 2))
                                 If NFormato607.TIPO_COMPROBANTE = 3 Or NFormato607.TIPO_COMPROBANTE = 4 Then
                                     If String.IsNullOrEmpty(NFormato607.NCF_MODIFICADO) Then
                                         Msg("Detalle:Linea: " & plinea & ":NCF: (" & NFormato607.NCF & "), Debe tener un NCF Modificado")
@@ -525,7 +525,7 @@ Partial Public Class frm_Verified
                         If Not String.IsNullOrEmpty(Trim(NFormato607.TIPO_IDENTFICACION)) Then
                             ' Identification type 3 needs a non-empty RNC field. A purely numeric
                             ' value of 0 or less is rejected, while alphanumeric values pass.
-                            If CDbl(Trim(NFormato607.TIPO_IDENTFICACION)) = 3 Then 'valido si es pasaporte el mismo puede estar vacío
+                            If CDoble(Trim(NFormato607.TIPO_IDENTFICACION)) = 3 Then 'valido si es pasaporte el mismo puede estar vacío
                                 If NFormato607.RNC.Trim() = String.Empty OrElse (IsNumeric(NFormato607.RNC.Trim()) AndAlso Val(NFormato607.RNC.Trim()) <= 0) Then
                                     Msg("Detalle:Linea: " & plinea & ": Pasaporte NO es válido")
                                 End If
@@ -553,8 +553,8 @@ Partial Public Class frm_Verified
                                     Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & NFormato607.FECHA_NCF.Substring(0, 6) & "),Es Diferente Al Periodo (" & PrPeriodo & ")")
                                 End If
                             Else
-                                If NFormato607.FECHA_RETENCION.Substring(0, 6) <> PrPeriodo Then
-                                    Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Retención:(" & NFormato607.FECHA_RETENCION.Substring(0, 6) & "),Es Diferente Al Periodo (" & PrPeriodo & ")")
+                                If Mid(NFormato607.FECHA_RETENCION, 1, 6) <> PrPeriodo Then
+                                    Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Retención:(" & Mid(NFormato607.FECHA_RETENCION, 1, 6) & "),Es Diferente Al Periodo (" & PrPeriodo & ")")
                                 End If
                             End If
                         Else
@@ -563,8 +563,8 @@ Partial Public Class frm_Verified
                                     Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Comprobante:(" & NFormato607.FECHA_NCF.Substring(0, 4) & "),Es Diferente Al Periodo (" & PrPeriodoXML & ")")
                                 End If
                             Else
-                                If NFormato607.FECHA_RETENCION.Substring(0, 4) <> PrPeriodoXML Then
-                                    Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Retención:(" & NFormato607.FECHA_RETENCION.Substring(0, 4) & "),Es Diferente Al Periodo (" & PrPeriodoXML & ")")
+                                If Mid(NFormato607.FECHA_RETENCION, 1, 4) <> PrPeriodoXML Then
+                                    Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Retención:(" & Mid(NFormato607.FECHA_RETENCION, 1, 4) & "),Es Diferente Al Periodo (" & PrPeriodoXML & ")")
                                 End If
                             End If
                         End If
@@ -583,7 +583,7 @@ Partial Public Class frm_Verified
                             ' with any other RNC is reported and not added. A negative type 12
                             ' amount skips this branch and reaches the "no puede ser negativo"
                             ' message below.
-                            If Not Numero_Negativo(NFormato607.MONTO_FACTURADO) And NFormato607.TIPO_COMPROBANTE = 12 Then
+                            If Numero_Negativo(NFormato607.MONTO_FACTURADO) And NFormato607.TIPO_COMPROBANTE = 12 Then
                                 If Trim(NFormato607.RNC) = Trim(PrRncCedula) Then
                                     PrMontofacturado += NFormato607.MONTO_FACTURADO
                                 Else

@@ -27,8 +27,8 @@ Partial Public Class frm_Verified
         Return Respuesta
     End Function
     ''' <summary>
-    ''' Fixed-width check of the 608 file. The header is always AR(0), so an empty file throws
-    ''' there. A wrong header length jumps to FIN and skips every line check.
+    ''' Fixed-width check of the 608 file. The header is always the first line; an empty file gives
+    ''' an empty header. A wrong header length jumps to FIN and skips every line check.
     ''' </summary>
     Private Sub Valida_608(ByVal RncCedula As String, ByVal Periodo As String, ByRef IntCantErr As Integer)
         Dim IntCant608 = "0", StrError As String = "", NCF As String = ""
@@ -42,6 +42,7 @@ Partial Public Class frm_Verified
         Dim AR() As String = IO.File.ReadAllLines(Trim(txtpath.Text))
         strPath = txtpath.Text
         Dim objArchivo As New IO.StreamReader(Trim(txtpath.Text))
+        objArchivo.Close()
         Dim ARLinea(20) As String
 
         Dim NFila As String
@@ -61,9 +62,9 @@ Partial Public Class frm_Verified
 
         SetText(AR.Length, lblTotalR)
 
-        StrLinea = RTrim(AR(0))
+        StrLinea = RTrim(AR.FirstOrDefault())
 
-        strEncabezadoArchivo = AR(0)
+        strEncabezadoArchivo = AR.FirstOrDefault()
 
         'Valida el largo del Encabezado
         If Periodo >= 201501 Then
@@ -124,7 +125,7 @@ Partial Public Class frm_Verified
             Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO conincide con el especificado en el archivo (" & TotalR & ")")
         End If
 
-        If TotalR < 2007 Then
+        If Val(TotalR) < 2007 Then
             Msg("Encabezado:Periodo:(" & TotalR & "), Debe ser mayor o igual al 2007")
         End If
 
@@ -172,7 +173,7 @@ Partial Public Class frm_Verified
                     End If
                 End If
 
-                If ARLinea(2) > 10 Then Msg("Detalle: Linea : " & plinea & ":Tipo de Anulación (" & ARLinea(2) & "), NO Valida")
+                If Not IsNumeric(ARLinea(2)) OrElse ARLinea(2) > 10 Then Msg("Detalle: Linea : " & plinea & ":Tipo de Anulación (" & ARLinea(2) & "), NO Valida")
 
                 'Verificar que el ncf no este repetido por RNC
                 Try
@@ -185,8 +186,8 @@ Partial Public Class frm_Verified
             End If
         Next
 
-        ' The comparison is late-bound and numeric, so a count of "000012" matches 12 lines.
-        If plinea <> strPeriodo Then Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strPeriodo & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
+        ' The comparison is numeric, so a count of "000012" matches 12 lines.
+        If plinea <> Val(strPeriodo) Then Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strPeriodo & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
 
 FIN:
 
@@ -194,7 +195,7 @@ FIN:
 
     ''' <summary>
     ''' Pipe-delimited variant with header code|RNC|period|count. A header with fewer than four
-    ''' fields throws on the missing index.
+    ''' fields is reported and stops the check.
     ''' </summary>
     Private Sub Valida_608_DELIMITED(ByVal RncCedula As String, ByVal Periodo As String, ByRef IntCantErr As Integer)
         Dim IntCant608 = "0", StrError As String = String.Empty
@@ -221,10 +222,14 @@ FIN:
 
         SetText(AR.Length, lblTotalR)
         strPath = txtpath.Text
-        StrLinea = RTrim(AR(0))
-        strEncabezadoArchivo = AR(0)
+        StrLinea = RTrim(AR.FirstOrDefault())
+        strEncabezadoArchivo = AR.FirstOrDefault()
 
         Dim arrayEncabezado() As String = StrLinea.Split("|")
+        If arrayEncabezado.Length < 4 Then
+            Msg("Encabezado:La Longitud del encabezado :(" & arrayEncabezado.Length & "), Debe Tener 4 campos ")
+            Exit Sub
+        End If
 
         If Not VALIDA_LENGTH(arrayEncabezado(0), 3, NFila) Then
             Msg("Encabezado:Codigo Inf. en el Archivo:(" & NFila & "), Incorrecto")
@@ -353,11 +358,11 @@ FIN:
                 ' NCFs before it. For example, a B voucher dated 20180430 gives 201804 < 201805
                 ' and is reported.
                 If D608.NCF.Substring(0, 1).ToUpper = "B" Then
-                    If Convert.ToInt64(D608.FECHA_NCF.Substring(0, 6)) < tipoComprobantePeriodoNuevo Then
+                    If Val(Mid(D608.FECHA_NCF, 1, 6)) < tipoComprobantePeriodoNuevo Then
                         Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                     End If
                 Else
-                    If Convert.ToInt64(D608.FECHA_NCF.Substring(0, 6)) >= tipoComprobantePeriodoNuevo Then
+                    If Val(Mid(D608.FECHA_NCF, 1, 6)) >= tipoComprobantePeriodoNuevo Then
                         Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                     End If
                 End If
@@ -366,9 +371,9 @@ FIN:
                 ' sides have the same length. A date of "0" is reported as a period mismatch.
                 If Len(Trim(Periodo)) = 6 Then
                     If D608.FECHA_NCF.Trim <> "" And D608.FECHA_NCF.Trim <> "0" Then
-                        If D608.FECHA_NCF.Substring(0, 6) > Periodo Then
+                        If Mid(D608.FECHA_NCF, 1, 6) > Periodo Then
                             Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & D608.FECHA_NCF & "), No puede ser mayor al Periodo (" & (Periodo) & ")")
-                        ElseIf D608.FECHA_NCF.Substring(0, 6) < Periodo Then
+                        ElseIf Mid(D608.FECHA_NCF, 1, 6) < Periodo Then
                             Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & D608.FECHA_NCF & "), No puede ser diferente al Periodo (" & (Periodo) & ")")
                         End If
                     Else
@@ -376,9 +381,9 @@ FIN:
                     End If
                 ElseIf Len(Trim(Periodo)) = 4 Then
                     If D608.FECHA_NCF.Trim <> "" And D608.FECHA_NCF.Trim <> "0" Then
-                        If D608.FECHA_NCF.Substring(0, 4) > Periodo Then
+                        If Mid(D608.FECHA_NCF, 1, 4) > Periodo Then
                             Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & D608.FECHA_NCF & "), No puede ser mayor al Periodo (" & (Periodo) & ")")
-                        ElseIf D608.FECHA_NCF.Substring(0, 4) < Periodo Then
+                        ElseIf Mid(D608.FECHA_NCF, 1, 4) < Periodo Then
                             Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & D608.FECHA_NCF & "), No puede ser mayor al Periodo (" & (Periodo) & ")")
                         End If
                     Else
@@ -390,7 +395,7 @@ FIN:
                 ' with the next line, only types 1 to 10 pass.
                 If Val(D608.TIPO_ANULACION) = 0 Then Msg("Detalle: Linea : " & plinea & ":Tipo de Anulación (" & D608.TIPO_ANULACION & "), NO Valida")
 
-                If D608.TIPO_ANULACION > 10 Then Msg("Detalle: Linea : " & plinea & ":Tipo de Anulación (" & D608.TIPO_ANULACION & "), NO Valida")
+                If Val(D608.TIPO_ANULACION) > 10 Then Msg("Detalle: Linea : " & plinea & ":Tipo de Anulación (" & D608.TIPO_ANULACION & "), NO Valida")
                 ' The RNC prefix is the same for every line, so this enforces NCF uniqueness
                 ' within the file.
                 If Filtro.Contains(NCedula & D608.NCF) Then
@@ -400,14 +405,14 @@ FIN:
                 End If
 
                 ' B vouchers of type 16 or 17 must be dated 201904 or later.
-                If D608.NCF.Substring(0, 1).ToUpper = "B" AndAlso (CInt(D608.NCF.Substring(1, 2)) = 16 OrElse CInt(D608.NCF.Substring(1, 2)) = 17) Then
-                    If CLng(D608.FECHA_NCF.Substring(0, 6)) < 201904 Then
+                If D608.NCF.Substring(0, 1).ToUpper = "B" AndAlso (Val(Mid(D608.NCF, 2, 2)) = 16 OrElse Val(Mid(D608.NCF, 2, 2)) = 17) Then
+                    If Val(Mid(D608.FECHA_NCF, 1, 6)) < 201904 Then
                         Msg("Detalle:Linea:" & plinea & " Fecha Comprobante (" & D608.FECHA_NCF & ") Debe ser una fecha válida mayor o igual al período 201904")
                     End If
                 End If
             End If
         Next
-        If plinea <> strPeriodo Then
+        If plinea <> Val(strPeriodo) Then
             Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strPeriodo & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
         End If
     End Sub

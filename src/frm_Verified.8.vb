@@ -49,6 +49,7 @@ Partial Public Class frm_Verified
         strPath = txtpath.Text
 
         Dim sr As New StreamReader(Trim(txtpath.Text))
+        sr.Close()
         'UBound(Lineas) indica que tiene un [1] registro por que encuentra salto de lineas
 
         ' Codigo 612 
@@ -80,10 +81,10 @@ Partial Public Class frm_Verified
         ' -- 
 
         'Validamos el encabezado del Archivo, antes de buscar los detalles 
-        linea = RTrim(Lineas(0))
+        linea = RTrim(Lineas.FirstOrDefault())
 
         ' Almacena el Encabezado para usar despues en el Proceso de Validacion de listado (N)
-        strEncabezadoArchivo = Lineas(0)
+        strEncabezadoArchivo = Lineas.FirstOrDefault()
 
         ' The length is measured after RTrim, so trailing spaces do not count. 54 = 3 + 11 + 6 + 6
         ' + 12 + 16, the six header fields listed above. If the header has the wrong length, none
@@ -165,7 +166,7 @@ Partial Public Class frm_Verified
                 End If
             End If
 
-            If pValidaTotales = True And CDbl(TotalMonto) <> T3 Then
+            If pValidaTotales = True And CDoble(TotalMonto) <> T3 Then
                 Msg("Encabezado:Monto Total Digitado:(" & T3 & "), NO coincide con el especificado en el archivo (" & TotalMonto & ")")
             End If
 
@@ -286,11 +287,11 @@ Partial Public Class frm_Verified
                         Msg("Detalle:Linea:" & CStr(plinea) & ": El Año/Mes de Fecha de Compra:(" & CampoDet(3) & "), No puede ser mayor al Periodo (" & PerioDesde & ")")
                     End If
 
-                    If Not Divisas(CInt(CampoDet(4))) Then
+                    If Not Divisas(Val(CampoDet(4))) Then
                         Msg("Detalle:Linea: " & CStr(plinea) & ":El tipo de divisa origen no es válido ")
                     End If
 
-                    If Not Divisas(CInt(CampoDet(5))) Then
+                    If Not Divisas(Val(CampoDet(5))) Then
                         Msg("Detalle:Linea: " & CStr(plinea) & ":El tipo de divisa destino no es válido ")
                     End If
 
@@ -316,7 +317,7 @@ Partial Public Class frm_Verified
 
             ' This compares the detail lines read up to the end of the file or the first blank
             ' line with the count declared in the header.
-            If plinea <> CDbl(CantReg) Then
+            If plinea <> Val(CantReg) Then
                 Msg("Encabezado:Cantidad de Registros en el Archivo:(" & CStr(CantReg) & "), NO Coincide con la Cantidad Calculada:(" & CStr(plinea) & ").")
             End If
 
@@ -358,6 +359,7 @@ Partial Public Class frm_Verified
         strPath = txtpath.Text
 
         Dim sr As New StreamReader(Trim(txtpath.Text))
+        sr.Close()
         'UBound(Lineas) indica que tiene un [1] registro por que encuentra salto de lineas
 
         ' Codigo 613 
@@ -390,10 +392,10 @@ Partial Public Class frm_Verified
         ' -- 
 
         'Validamos el encabezado del Archivo, antes de buscar los detalles 
-        linea = RTrim(Lineas(0))
+        linea = RTrim(Lineas.FirstOrDefault())
 
         ' Almacena el Encabezado para usar despues en el Proceso de Validacion de listado (N)
-        strEncabezadoArchivo = Lineas(0)
+        strEncabezadoArchivo = Lineas.FirstOrDefault()
 
         ' The length is measured after RTrim. 54 = 3 + 11 + 6 + 6 + 12 + 16. If the header has the
         ' wrong length, none of the detail lines are checked.
@@ -470,7 +472,7 @@ Partial Public Class frm_Verified
                 End If
             End If
 
-            If pValidaTotales = True And CDbl(TotalMonto) <> T3 Then
+            If pValidaTotales = True And CDoble(TotalMonto) <> T3 Then
                 Msg("Encabezado:Monto Total Digitado:(" & T3 & "), NO coincide con el especificado en el archivo (" & TotalMonto & ")")
             End If
 
@@ -580,11 +582,11 @@ Partial Public Class frm_Verified
                         Msg("Detalle:Linea:" & CStr(plinea) & ": El Año/Mes de Fecha de Compra:(" & CampoDet(3) & "), No puede ser mayor al Periodo (" & PerioDesde & ")")
                     End If
 
-                    If Not Divisas(CInt(CampoDet(4))) Then
+                    If Not Divisas(Val(CampoDet(4))) Then
                         Msg("Detalle:Linea: " & CStr(plinea) & ":El tipo de divisa origen no es válido ")
                     End If
 
-                    If Not Divisas(CInt(CampoDet(5))) Then
+                    If Not Divisas(Val(CampoDet(5))) Then
                         Msg("Detalle:Linea: " & CStr(plinea) & ":El tipo de divisa destino no es válido ")
                     End If
 
@@ -607,7 +609,7 @@ Partial Public Class frm_Verified
 
             Next
 
-            If plinea <> CDbl(CantReg) Then
+            If plinea <> Val(CantReg) Then
                 Msg("Encabezado:Cantidad de Registros en el Archivo:(" & CStr(CantReg) & "), NO Coincide con la Cantidad Calculada:(" & CStr(plinea) & ").")
             End If
 

@@ -30,11 +30,10 @@ Partial Public Class frm_Verified
 
         ' The file is opened twice. arrConsolidated gives the total line count (header included)
         ' and the raw header. objReader walks the file line by line, so plinea ends up counting
-        ' only detail lines. arrConsolidated(0) is used without a length check, so the file must
-        ' hold at least one line.
+        ' only detail lines. An empty file gives an empty header.
         Dim arrConsolidated As String() = IO.File.ReadAllLines(Trim$(txtpath.Text))
         strPath = txtpath.Text
-        Dim objReader As New System.IO.StreamReader(Trim$(txtpath.Text))
+        Using objReader As New System.IO.StreamReader(Trim$(txtpath.Text))
         Dim Campo(13) As String
         Dim Encabezado_Campo(4) As String
 
@@ -50,7 +49,7 @@ Partial Public Class frm_Verified
 
         'Verificaion de Encabezado
         reg = RTrim(objReader.ReadLine)
-        strEncabezadoArchivo = arrConsolidated(0)
+        strEncabezadoArchivo = arrConsolidated.FirstOrDefault()
         ' RTrim removes only trailing spaces, so a trailing "|" still adds an empty fifth field
         ' and fails the count of 4.
         Encabezado_Campo = reg.Split("|")
@@ -190,9 +189,8 @@ Partial Public Class frm_Verified
                         Msg("Detalle:Linea: " & plinea & ": Nombre de la persona cliente: (" & Campo(2) & "), excedió la longitud límite de 115 caracteres")
                     End If
 
-                    ' Inside the character class, "*-_" is a range from '*' to '_'. The pattern
-                    ' therefore also accepts characters such as '.', ',', ';', '?' and '[', but no
-                    ' lowercase letters. An empty value fails because of the '+'.
+                    ' The pattern accepts capital letters, digits, spaces and the symbols it lists,
+                    ' but no lowercase letters. An empty value fails because of the '+'.
                     If Not ValidaAlfaNumerico_Mayuscula_Espacio(Campo(2).ToString.Trim) Then
                         Msg("Detalle:Linea: " & plinea & ": Nombre de la persona cliente: (" & Campo(2) & ") solo puede tener caracteres alfanuméricos, y las letras debe ir en mayúsculas")
                     End If
@@ -387,13 +385,14 @@ Partial Public Class frm_Verified
                 Msg("Encabezado:Cantidad de Registros en el Archivo:(" & TotalRegistros & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
             End If
         End If
+        End Using
     End Sub
 
     ''' <summary>
     ''' Builds a new Regex on every call. Matching is case-sensitive.
     ''' </summary>
     Public Function ValidaAlfaNumerico_Mayuscula_Espacio(value As String) As Boolean
-        Dim sRegEx As New Regex("^[A-Z0-9!@#$%^&*()/*-_ ]+$")
+        Dim sRegEx As New Regex("^[A-Z0-9!@#$%^&*()/*\-_ ]+$")
         If sRegEx.IsMatch(value) = True Then
             Return True
         Else

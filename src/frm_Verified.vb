@@ -90,6 +90,7 @@ Partial Public Class frm_Verified
 
     Private Sub OpenFileDialog1_FileOk(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
 
+        If Not strm Is Nothing Then strm.Close()
         strm = OpenFileDialog1.OpenFile()
         Me.txtpath.Text = OpenFileDialog1.FileName.ToString
 
@@ -196,10 +197,10 @@ Partial Public Class frm_Verified
             End If
 
         Catch ex As Exception
-            If ex.Message <> "Thread was being aborted." Then
+            If Not TypeOf ex Is ThreadAbortException Then
                 strErrorCatch = "Error procesando información: " & ex.Message
                 intCantErr = 1
-                txtError.Text += strErrorCatch
+                Me.Invoke(New MethodInvoker(Sub() txtError.Text += strErrorCatch))
                 bError = False
                 Procesar_Error()
             End If
@@ -432,6 +433,7 @@ Partial Public Class frm_Verified
         SetAtrrT(True, txtOpenDialog, "Enabled")
         SetAtrrT(True, btnVerified, "Enabled")
         SetAtrrT(False, btnCancel, "Enabled")
+        SetAtrrT(True, txtITBISRet, "Enabled")
     End Sub
 
 End Class

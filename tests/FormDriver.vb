@@ -91,12 +91,17 @@ Public Class FormDriver
         Return Text("txtError").Split(New String() {vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
-    ''' <summary>A check that found nothing: no error listed, Guardar offered.</summary>
+    ''' <summary>
+    ''' A check that found nothing: no error listed, Guardar offered, and the file left free for
+    ''' the user to edit and save again.
+    ''' </summary>
     Public Sub AssertClean()
         Assert.That(Text("txtError"), [Is].Empty)
         Assert.That(Text("lblDetalleBarra"), [Is].EqualTo("Proceso Completado"))
         Assert.That(Shown("btnGuardar") And Not Shown("btnVerErr"), [Is].True)
         OwnedByTheWindow("btnGuardar")
+        Using IO.File.Open(Text("txtpath"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
     End Sub
 
     ''' <summary>A check that listed exactly these errors, numbered and counted, and offers Ver Errores.</summary>

@@ -60,6 +60,27 @@ Public Class Format606Tests
     End Sub
 
     ''' <summary>
+    ''' A header count that is not a number, an NCF too short to hold its type and a passport
+    ''' longer than 11 characters are listed, and the check goes on to the end.
+    ''' </summary>
+    <Test>
+    Public Sub MalformedFields_AreListedNotAFailure()
+        Using driver As New FormDriver()
+            driver.Check("606", Rnc, "202401", "606|" & Rnc & "|202401|A", Line606("A01"), Line606("B0100000002").Replace(Supplier & "|1|", "PASAPORTE123|3|"))
+            driver.AssertErrors(
+                "Encabezado:Cantidad Registros:(A), NO es un numero válido",
+                "Detalle:-1:El archivo NO debe estar en Cero (0).",
+                "Detalle:Linea: 1:NCF NO válido para este periodo: 202401",
+                "Detalle:Linea: 1:NCF Invalido !",
+                "Detalle:Linea: 1:Tipo de Comprobante: (A01), NO es válido ",
+                "Detalle:Linea: 2:RNC/Cédula: (PASAPORTE123), NO es válido ",
+                "Detalle: Linea : 2:Tipo Identificacion : (3), No válido",
+                "Detalle:Linea: 2:El Pasaporte: (PASAPORTE123), es invalido",
+                "Encabezado:Cantidad de Registros en el Archivo:(A), NO Coincide con la Cantidad Calculada:(2).")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The header must name 606, the typed RNC and period; one without its four fields stops the
     ''' check before any line.
     ''' </summary>

@@ -45,4 +45,13 @@ Public Class Format646656Tests
         End Using
     End Sub
 
+    ''' <summary>A blank line or one short of its nine fields is listed, and the check goes on.</summary>
+    <Test>
+    Public Sub File656WithShortLines_ListsThemNotAFailure()
+        Using driver As New FormDriver()
+            driver.Check("656", Rnc, "202401", "656|" & Rnc & "|202401|3", Line656(), "", Supplier & "|1|8436.80.90")
+            driver.AssertErrors("Detalle:1:El archivo no contiene información.", "Detalle:2:El archivo no contiene información.")
+        End Using
+    End Sub
+
 End Class

@@ -35,4 +35,28 @@ Public Class InputTests
         End Using
     End Sub
 
+    ''' <summary>An empty file is checked as a file whose header is empty, by every validator.</summary>
+    <TestCase("606", "202401", "Encabezado:La Longitud del encabezado :(1), Debe Tener 4 campos ")>
+    <TestCase("607", "202401", "Encabezado:La Longitud del encabezado :(1), Debe Tener 4 campos ")>
+    <TestCase("607", "201702", "Encabezado:La Longitud del encabezado :(0), Debe Tener 48 caracteres ")>
+    <TestCase("608", "202401", "Encabezado:La Longitud del encabezado :(1), Debe Tener 4 campos ")>
+    <TestCase("608", "201702", "Encabezado:La Longitud del encabezado :(0), Debe Tener 26 caracteres ")>
+    <TestCase("612", "202401", "Encabezado:La Longitud del encabezado :(0), Debe Tener 54 caracteres ")>
+    <TestCase("613", "202401", "Encabezado:La Longitud del encabezado :(0), Debe Tener 54 caracteres ")>
+    <TestCase("646", "202401", "Encabezado: La cantidad de campos en el encabezado no es el correcto, [1] de [4]")>
+    <TestCase("656", "202401", "La Longitud del encabezado :(1), Debe Tener 4 campos ")>
+    Public Sub EmptyFile_IsListedAsAWrongHeader(code As String, periodo As String, expected As String)
+        Using driver As New FormDriver()
+            driver.Choose(code)
+            driver.Type("txtRnc", Samples.Rnc)
+            driver.Type("txtPeriodo", periodo)
+            driver.Type("txtPeriodoHasta", periodo)
+            driver.Type("txtITBIFac", "180")
+            driver.Type("txtMontoFac", "1000")
+            driver.WriteFile()
+            driver.Verify()
+            driver.AssertErrors(expected)
+        End Using
+    End Sub
+
 End Class

@@ -27,15 +27,28 @@ Public Class ResultTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The picked file is gone when Verificar is pressed. The worker writes the failure into the
+    ''' error box through the window's thread, so it shows even where a control refuses a call
+    ''' from another thread.
+    ''' </summary>
     <Test>
     Public Sub FailureInsideACheck_IsReportedInTheBoxAndTheReport()
-        Using driver As New FormDriver()
-            File.Delete(Report)
-            driver.Check("656", Rnc, "202401", "656|" & Rnc & "|202401|1", Supplier & "|1|8436.80.90")
-            Const failure As String = "Error procesando información: "
-            Assert.That(driver.Text("txtError"), Does.StartWith(failure))
-            Assert.That(File.ReadAllText(Report), Does.Contain(failure))
-        End Using
+        Dim crossThreadChecks = Control.CheckForIllegalCrossThreadCalls
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Using driver As New FormDriver()
+                File.Delete(Report)
+                driver.Check("656", Rnc, "202401", "656|" & Rnc & "|202401|1", Line656())
+                File.Delete(driver.Text("txtpath"))
+                driver.Verify()
+                Const failure As String = "Error procesando información: "
+                Assert.That(driver.Text("txtError"), Does.StartWith(failure))
+                Assert.That(File.ReadAllText(Report), Does.Contain(failure))
+            End Using
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = crossThreadChecks
+        End Try
     End Sub
 
     Private Shared Function Encrypt(text As String) As String
