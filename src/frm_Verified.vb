@@ -7,9 +7,9 @@ Imports System.Security.Cryptography
 Partial Public Class frm_Verified
     Inherits System.Windows.Forms.Form
 
-    Dim y As Thread
-    Private d As SetTextCallback
-    Private d2 As SetValueCallback
+    Dim WorkerThread As Thread
+    Private dSetText As SetTextCallback
+    Private dSetAttribute As SetValueCallback
     Private Stopth As Boolean
     Private strm As Stream
     Dim _Msg As StringBuilder
@@ -100,15 +100,15 @@ Partial Public Class frm_Verified
     Private Sub Verified_Data()
         Try
             'Controles inactivos
-            SetAtrrT(False, cbFormato, "Enabled")
-            SetAtrrT(False, txtRnc, "Enabled")
-            SetAtrrT(False, txtPeriodo, "Enabled")
-            SetAtrrT(False, txtITBIFac, "Enabled")
-            SetAtrrT(False, txtMontoFac, "Enabled")
-            SetAtrrT(False, txtOpenDialog, "Enabled")
-            SetAtrrT(False, btnVerified, "Enabled")
-            SetAtrrT(True, btnCancel, "Enabled")
-            SetAtrrT(False, txtITBISRet, "Enabled")
+            SetAttribute(False, cbFormato, "Enabled")
+            SetAttribute(False, txtRnc, "Enabled")
+            SetAttribute(False, txtPeriodo, "Enabled")
+            SetAttribute(False, txtITBIFac, "Enabled")
+            SetAttribute(False, txtMontoFac, "Enabled")
+            SetAttribute(False, txtOpenDialog, "Enabled")
+            SetAttribute(False, btnVerified, "Enabled")
+            SetAttribute(True, btnCancel, "Enabled")
+            SetAttribute(False, txtITBISRet, "Enabled")
 
             Dim obj606 As New DetailEnvios.Detalle606
             Dim obj607 As New DetailEnvios.Detalle607
@@ -150,26 +150,26 @@ Partial Public Class frm_Verified
             End If
 
             'Controles activos
-            SetAtrrT(True, cbFormato, "Enabled")
-            SetAtrrT(True, txtRnc, "Enabled")
-            SetAtrrT(True, txtPeriodo, "Enabled")
-            SetAtrrT(True, txtITBIFac, "Enabled")
-            SetAtrrT(True, txtMontoFac, "Enabled")
-            SetAtrrT(True, txtOpenDialog, "Enabled")
-            SetAtrrT(True, txtITBISRet, "Enabled")
+            SetAttribute(True, cbFormato, "Enabled")
+            SetAttribute(True, txtRnc, "Enabled")
+            SetAttribute(True, txtPeriodo, "Enabled")
+            SetAttribute(True, txtITBIFac, "Enabled")
+            SetAttribute(True, txtMontoFac, "Enabled")
+            SetAttribute(True, txtOpenDialog, "Enabled")
+            SetAttribute(True, txtITBISRet, "Enabled")
             strTotalReg = Trim(lblTotalR.Text)
             If Count = 0 Then
                 SetText("", lblTotalR)
                 SetText("", lblRegAct)
                 SetText("", lblErrores)
             End If
-            SetAtrrT(True, btnVerified, "Enabled")
-            SetAtrrT(False, btnCancel, "Enabled")
+            SetAttribute(True, btnVerified, "Enabled")
+            SetAttribute(False, btnCancel, "Enabled")
 
             SetText("Proceso Completado", lblDetalleBarra)
 
-            y = Nothing
-            d = Nothing
+            WorkerThread = Nothing
+            dSetText = Nothing
             If Not strm Is Nothing Then strm.Close()
             bError = True
             If Trim(txtError.Text) <= "" Then
@@ -189,11 +189,11 @@ Partial Public Class frm_Verified
                     strArchivoTXT = Encrypt(Strings.Right(strEncabezadoArchivo?.Trim, 16)) & "8i4" & Encrypt("S") & "." & Encrypt(Mid(strEncabezadoArchivo?.Trim, 1, 3)) & Encrypt("2") & Encrypt(strTotalReg) & Encrypt(txtRnc.Text) & Encrypt(Trim(intPeriodo)) & Encrypt(dbAdelantoITBIS)
                 End If
 
-                SetAtrrT(True, btnGuardar, "Visible")
-                d2 = Nothing
+                SetAttribute(True, btnGuardar, "Visible")
+                dSetAttribute = Nothing
             Else
-                SetAtrrT(True, btnVerErr, "Visible")
-                d2 = Nothing
+                SetAttribute(True, btnVerErr, "Visible")
+                dSetAttribute = Nothing
             End If
 
         Catch ex As Exception
@@ -304,12 +304,12 @@ Partial Public Class frm_Verified
 
 #Region "Void"
 
-        If y Is Nothing Then
+        If WorkerThread Is Nothing Then
 
             dtInicioEjecucion = Now
             tTiempoEjecucion.Start()
-            y = New Thread(AddressOf Verified_Data)
-            y.Start()
+            WorkerThread = New Thread(AddressOf Verified_Data)
+            WorkerThread.Start()
         End If
 
 #End Region
@@ -321,7 +321,7 @@ Partial Public Class frm_Verified
     ''' time stays shown and the timer stops.
     ''' </summary>
     Private Sub tTiempoEjecucion_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tTiempoEjecucion.Tick
-        Dim worker As Thread = y
+        Dim worker As Thread = WorkerThread
         lblTiempoDeEjecucion.Text = (Now - dtInicioEjecucion).ToString("hh\:mm\:ss")
         If worker Is Nothing OrElse Not worker.IsAlive Then tTiempoEjecucion.Stop()
     End Sub
@@ -329,10 +329,10 @@ Partial Public Class frm_Verified
     Private Sub Cerrar_Thread()
 
         Try
-            If Not y Is Nothing Then y.Abort()
-            y = Nothing
-            d = Nothing
-            d2 = Nothing
+            If Not WorkerThread Is Nothing Then WorkerThread.Abort()
+            WorkerThread = Nothing
+            dSetText = Nothing
+            dSetAttribute = Nothing
             If Not strm Is Nothing Then
                 strm.Close()
                 strm = Nothing
@@ -344,13 +344,13 @@ Partial Public Class frm_Verified
         End Try
     End Sub
 
-    Private Sub SetAtrrT(ByVal Value As Boolean, ByVal objObjeto As Object, ByVal [Property] As String)
+    Private Sub SetAttribute(ByVal Value As Boolean, ByVal objObjeto As Object, ByVal [Property] As String)
         ' The form is asked, not the control: a hidden button has no handle yet, and Mono then
         ' answers False on any thread, so the worker would make the button and it never paints.
         If Me.InvokeRequired Then
 
-            d2 = New SetValueCallback(AddressOf SetAtrrT)
-            Me.Invoke(d2, New Object() {Value, objObjeto, [Property]})
+            dSetAttribute = New SetValueCallback(AddressOf SetAttribute)
+            Me.Invoke(dSetAttribute, New Object() {Value, objObjeto, [Property]})
         Else
             If [Property] = "Enabled" Then
                 objObjeto.Enabled = Value
@@ -362,8 +362,8 @@ Partial Public Class frm_Verified
 
     Private Sub SetText(ByVal text As String, ByVal objObjeto As Object)
         If objObjeto.InvokeRequired Then
-            d = New SetTextCallback(AddressOf SetText)
-            Me.Invoke(d, New Object() {text, objObjeto})
+            dSetText = New SetTextCallback(AddressOf SetText)
+            Me.Invoke(dSetText, New Object() {text, objObjeto})
 
         Else
             If objObjeto.GetType.Name = "Label" Then
@@ -425,15 +425,15 @@ Partial Public Class frm_Verified
         ' An update the stopped worker had already sent runs now, not over the lines below.
         Application.DoEvents()
         SetText("Proceso Cancelado", lblDetalleBarra)
-        SetAtrrT(True, cbFormato, "Enabled")
-        SetAtrrT(True, txtRnc, "Enabled")
-        SetAtrrT(True, txtPeriodo, "Enabled")
-        SetAtrrT(True, txtITBIFac, "Enabled")
-        SetAtrrT(True, txtMontoFac, "Enabled")
-        SetAtrrT(True, txtOpenDialog, "Enabled")
-        SetAtrrT(True, btnVerified, "Enabled")
-        SetAtrrT(False, btnCancel, "Enabled")
-        SetAtrrT(True, txtITBISRet, "Enabled")
+        SetAttribute(True, cbFormato, "Enabled")
+        SetAttribute(True, txtRnc, "Enabled")
+        SetAttribute(True, txtPeriodo, "Enabled")
+        SetAttribute(True, txtITBIFac, "Enabled")
+        SetAttribute(True, txtMontoFac, "Enabled")
+        SetAttribute(True, txtOpenDialog, "Enabled")
+        SetAttribute(True, btnVerified, "Enabled")
+        SetAttribute(False, btnCancel, "Enabled")
+        SetAttribute(True, txtITBISRet, "Enabled")
     End Sub
 
 End Class

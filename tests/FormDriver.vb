@@ -69,7 +69,7 @@ Public Class FormDriver
 
     ''' <summary>The thread of the running check, Nothing when none runs.</summary>
     Public Function Worker() As Thread
-        Return TryCast(GetType(frm_Verified).GetField("y", Hidden).GetValue(Form), Thread)
+        Return TryCast(GetType(frm_Verified).GetField("WorkerThread", Hidden).GetValue(Form), Thread)
     End Function
 
     Public Sub Pump(done As Func(Of Boolean))
