@@ -48,17 +48,10 @@ Partial Public Class frm_Verified
 
         Dim ArrEncabezado(intNumMaxColumnas) As String
 
-        Dim strErr1 As String = String.Empty
-        Dim strErr2 As String = String.Empty
-        Dim strErr3 As String = String.Empty
-        Dim strErr4 As String = String.Empty
-        Dim strErr5 As String = String.Empty
-        Dim strErr6 As String = String.Empty
-        Dim strErr7 As String = String.Empty
-        Dim strErr8 As String = String.Empty
-        Dim strErr9 As String = String.Empty
-        Dim strErr10 As String = String.Empty
-        Dim strErr11 As String = String.Empty
+        Dim strCodArchivo As String = String.Empty
+        Dim strRncArchivo As String = String.Empty
+        Dim strPeriodoArchivo As String = String.Empty
+        Dim strCantidadReg As String = String.Empty
 
         Dim DictenciasNCF As New SortedList()
         ' Vouchers dated before this date are held to the 16% ITBIS cap; later ones to 18%.
@@ -91,55 +84,55 @@ Partial Public Class frm_Verified
         End If
 
         'VALIDO EL ENCABEZADO DEL ARCHIVO
-        If VALIDA_LENGTH(VDatos(0), 3, strErr1) = False Then
-            Msg("Encabezado:" & "Codigo Inf. en el Archivo:(" & strErr1 & "), Incorrecto")
+        If VALIDA_LENGTH(VDatos(0), 3, strCodArchivo) = False Then
+            Msg("Encabezado:" & "Codigo Inf. en el Archivo:(" & strCodArchivo & "), Incorrecto")
         End If
 
-        If VALIDA_LENGTH(VDatos(1), 11, strErr2) = False Then
-            Msg("Encabezado:RNC/Cédula:(" & strErr2 & "),  NO es válido")
+        If VALIDA_LENGTH(VDatos(1), 11, strRncArchivo) = False Then
+            Msg("Encabezado:RNC/Cédula:(" & strRncArchivo & "),  NO es válido")
         End If
 
-        If VALIDA_LENGTH(VDatos(2), 6, strErr3) = False Then
+        If VALIDA_LENGTH(VDatos(2), 6, strPeriodoArchivo) = False Then
             If String.IsNullOrEmpty(VDatos(2)) Then
                 Msg("Encabezado:Periodo: NO puede estar vacío")
             Else
-                Msg("Encabezado:Periodo:(" & strErr3 & "), NO es válido")
+                Msg("Encabezado:Periodo:(" & strPeriodoArchivo & "), NO es válido")
             End If
         End If
 
-        If VALIDA_LENGTH(VDatos(3), 12, strErr4) = False Then
-            Msg("Encabezado:Cantidad Registros:(" & strErr4 & "), NO es válido")
+        If VALIDA_LENGTH(VDatos(3), 12, strCantidadReg) = False Then
+            Msg("Encabezado:Cantidad Registros:(" & strCantidadReg & "), NO es válido")
         End If
 
-        If strErr1 <> "606" Then
-            Msg("Encabezado:" & "Codigo Inf. en el Archivo:(" & strErr1 & "), No Corresponde al Selecionado ->606")
+        If strCodArchivo <> "606" Then
+            Msg("Encabezado:" & "Codigo Inf. en el Archivo:(" & strCodArchivo & "), No Corresponde al Selecionado ->606")
         End If
 
-        If RncValido(strErr2, True) = False Then
-            Msg("Encabezado:RNC/Cédula:(" & strErr2 & "),  NO es válido")
+        If RncValido(strRncArchivo, True) = False Then
+            Msg("Encabezado:RNC/Cédula:(" & strRncArchivo & "),  NO es válido")
         End If
 
         ' The RNC in the header must equal the RncCedula passed in.
-        If Trim(strErr2) <> RncCedula Then
-            Msg("Encabezado:RNC/Cédula:(" & strErr2 & "), NO Coincide con el Usuario Conectado")
+        If Trim(strRncArchivo) <> RncCedula Then
+            Msg("Encabezado:RNC/Cédula:(" & strRncArchivo & "), NO Coincide con el Usuario Conectado")
         End If
 
-        If ValidaFecha(strErr3, "yyyyMM") = False Then
-            Msg("Encabezado:Periodo:(" & strErr3 & "), NO es válido")
+        If ValidaFecha(strPeriodoArchivo, "yyyyMM") = False Then
+            Msg("Encabezado:Periodo:(" & strPeriodoArchivo & "), NO es válido")
         End If
 
-        If NumeroValido(strErr4, 12, False, False) = False Then
-            Msg("Encabezado:Cantidad Registros:(" & strErr4 & "), NO es un numero válido")
+        If NumeroValido(strCantidadReg, 12, False, False) = False Then
+            Msg("Encabezado:Cantidad Registros:(" & strCantidadReg & "), NO es un numero válido")
         End If
 
-        If Val(strErr4) = 0 Then
+        If Val(strCantidadReg) = 0 Then
             Msg("Detalle:" & CStr(Me.plinea - 1) & ":El archivo NO debe estar en Cero (0).")
         End If
 
         ' Both values are compared as text, so the period typed in must use the same yyyyMM form
         ' as the file.
-        If strErr3 <> Periodo Then
-            Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & strErr3 & ")")
+        If strPeriodoArchivo <> Periodo Then
+            Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & strPeriodoArchivo & ")")
         End If
 
         ' Periodo must be numeric here, or CDbl throws.
@@ -312,7 +305,7 @@ Partial Public Class frm_Verified
 
 
                 'VERIFICA SI SE REPITE EL NCF Y RNC DELIMITADO
-                If ValidaNCF(strErr2.Trim, Formato606.RNC.Trim, Formato606.NCF.Trim, 606, strMsgNCF, 1) = True Then
+                If ValidaNCF(strRncArchivo.Trim, Formato606.RNC.Trim, Formato606.NCF.Trim, 606, strMsgNCF, 1) = True Then
                     Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & strMsgNCF)
                 End If
 
@@ -355,7 +348,7 @@ Partial Public Class frm_Verified
                                     ' prefix, so "B0100000001" gives 1.
                                     Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 2, 2)), Integer)
                                     If Not String.IsNullOrEmpty(Formato606.NCF_MODIFICADO) Then
-                                        If ValidaNCF(strErr2.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
+                                        If ValidaNCF(strRncArchivo.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
                                             Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & Replace(strMsgNCF, "NCF", "NCF MODIFICADO"))
                                         End If
                                     End If
@@ -444,7 +437,7 @@ Partial Public Class frm_Verified
                                         End If
 
                                         If Not String.IsNullOrEmpty(Formato606.NCF_MODIFICADO) Then
-                                            If ValidaNCF(strErr2.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
+                                            If ValidaNCF(strRncArchivo.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
                                                 Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & Replace(strMsgNCF, "NCF", "NCF MODIFICADO"))
                                             End If
                                         End If
@@ -553,7 +546,7 @@ Partial Public Class frm_Verified
 
                                         If (Formato606.NCF_MODIFICADO.Trim > "") Then
 
-                                            If ValidaNCF(strErr2.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
+                                            If ValidaNCF(strRncArchivo.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
                                                 Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & Replace(strMsgNCF, "NCF", "NCF MODIFICADO"))
                                             End If
 
@@ -645,13 +638,13 @@ Partial Public Class frm_Verified
                     ' and the line must carry retained ITBIS or income-tax retention.
                     If Trim(Formato606.TIPO_BIENES_SERVICIOS) <> "11" Then
                         If Not String.IsNullOrEmpty(Formato606.FECHA_NCF) Then
-                            If Formato606.FECHA_NCF.Substring(0, 6) <> strErr3 Then
+                            If Formato606.FECHA_NCF.Substring(0, 6) <> strPeriodoArchivo Then
                                 If Not String.IsNullOrEmpty(Formato606.FECHA_PAGO_STR) Then
                                     ' Removing every "0" leaves nothing for "00000000", so an
                                     ' all-zero payment date is treated the same as an absent one.
                                     If Formato606.FECHA_PAGO_STR.Replace("0", "").Trim.Length > 0 Then
-                                        If Formato606.FECHA_PAGO_STR.Substring(0, 6) <> strErr3 Then
-                                            Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & ": El Ańo/Mes de Fecha Pago:(" & Formato606.FECHA_PAGO_STR & "),Es Diferente Al Periodo (" & strErr3 & ")")
+                                        If Formato606.FECHA_PAGO_STR.Substring(0, 6) <> strPeriodoArchivo Then
+                                            Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & ": El Ańo/Mes de Fecha Pago:(" & Formato606.FECHA_PAGO_STR & "),Es Diferente Al Periodo (" & strPeriodoArchivo & ")")
                                         Else
                                             If CDoble(Formato606.ITBIS_RETENIDO) > 0 Or CDoble(Formato606.MONTO_RETENCION_RENTA) > 0 Then
                                             Else
@@ -660,11 +653,11 @@ Partial Public Class frm_Verified
                                         End If
                                     End If
                                 Else
-                                    Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & ": El Ańo/Mes de Fecha Comprobante:(" & Formato606.FECHA_NCF & "),Es Diferente Al Periodo (" & strErr3 & ")")
+                                    Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & ": El Ańo/Mes de Fecha Comprobante:(" & Formato606.FECHA_NCF & "),Es Diferente Al Periodo (" & strPeriodoArchivo & ")")
                                 End If
 
-                                If Formato606.FECHA_NCF.Substring(0, 6) > strErr3 Then
-                                    Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & ": El Ańo/Mes de Fecha Comprobante:(" & Formato606.FECHA_NCF & "), No puede ser mayor al Periodo (" & strErr3 & ")")
+                                If Formato606.FECHA_NCF.Substring(0, 6) > strPeriodoArchivo Then
+                                    Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & ": El Ańo/Mes de Fecha Comprobante:(" & Formato606.FECHA_NCF & "), No puede ser mayor al Periodo (" & strPeriodoArchivo & ")")
                                 End If
                             End If
 
@@ -694,7 +687,7 @@ Partial Public Class frm_Verified
                 ' subtracted after the loop. Every other type adds only its ITBIS Facturado here.
                 ' Its remaining amounts are added in the field checks below, which skip 4 and 34
                 ' so nothing is counted twice.
-                If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
 
                     If Formato606.TIPO_COMPROBANTE = 4 Or Formato606.TIPO_COMPROBANTE = 34 Then
 
@@ -744,12 +737,12 @@ Partial Public Class frm_Verified
 
                     ' These service-retention rules apply only when the header RNC has 9
                     ' characters and the supplier identification type is 2.
-                    If strErr2.Length = 9 Then
+                    If strRncArchivo.Length = 9 Then
                         If Val(Formato606.TIPO_IDENTFICACION) = 2 And CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) > 0 Then
                             ' The non-zero retention amount is required only for periods up to and
                             ' including 202606. Later periods are handled by the check after the
                             ' retention-type checks.
-                            If CDoble(strErr3) <= 202606 AndAlso CDoble(Formato606.MONTO_RETENCION_RENTA) = 0 Then
+                            If CDoble(strPeriodoArchivo) <= 202606 AndAlso CDoble(Formato606.MONTO_RETENCION_RENTA) = 0 Then
                                 Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Retención Renta debe contener un valor mayor a 0.00")
                             End If
 
@@ -776,7 +769,7 @@ Partial Public Class frm_Verified
                 End If
 
                 If CDoble(Formato606.MONTO_RETENCION_RENTA) > 0 Then
-                    If strErr2.Length = 9 Then
+                    If strRncArchivo.Length = 9 Then
                         If CDoble(Formato606.TIPO_RETENCION_EN_ISR) <> 7 And CDoble(Formato606.TIPO_RETENCION_EN_ISR) <> 9 Then
                             If Formato606.FECHA_PAGO_STR.Replace("0", "").Trim.Length = 0 And Integer.Parse(Formato606.TIPO_IDENTFICACION) <> 2 And CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) = 0 Then
                                 Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Retención debe de tener valor los campos FECHA PAGO, MONTO FACTURADO EN SERVICIOS y TIPO IDENTIFICACION = 2")
@@ -786,7 +779,7 @@ Partial Public Class frm_Verified
                 End If
 
                 If Val(Formato606.TIPO_RETENCION_EN_ISR) > 0 Then
-                    If strErr2.Length = 9 Then
+                    If strRncArchivo.Length = 9 Then
                         If CDoble(Formato606.TIPO_RETENCION_EN_ISR) <> 7 And CDoble(Formato606.TIPO_RETENCION_EN_ISR) <> 9 Then
                             If Formato606.FECHA_PAGO_STR.Replace("0", "").Trim.Length = 0 And Integer.Parse(Formato606.TIPO_IDENTFICACION) <> 2 And CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) = 0 Then
                                 Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Tipo Retención en ISR debe incluir valor en los campos: FECHA PAGO, MONTO FACTURADO EN SERVICIOS y TIPO IDENTIFICACION = 2")
@@ -799,7 +792,7 @@ Partial Public Class frm_Verified
                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Retencion Renta debe incluir el Tipo Retención en ISR.")
                 End If
 
-                If CDoble(strErr3) > 202606 Then
+                If CDoble(strPeriodoArchivo) > 202606 Then
 
                     ' For periods after 202606 a retention type with no retention amount is
                     ' reported. The one exception is type 7 on an e-NCF of type 45 that has a
@@ -820,9 +813,9 @@ Partial Public Class frm_Verified
                 'valida reporte 606
                 If Formato606.ITBIS_RETENIDO.Trim.Length = 0 Then
                     If Formato606.FECHA_PAGO_STR.Trim.Length > 0 And CDoble(Formato606.ITBIS_FACTURADO) > 0 Then
-                        If Formato606.FECHA_PAGO_STR.Substring(0, 6) = strErr3 Then
-                            If strErr2.Length = 9 Then
-                                If Formato606.FECHA_NCF.Substring(0, 6) <> strErr3 Then
+                        If Formato606.FECHA_PAGO_STR.Substring(0, 6) = strPeriodoArchivo Then
+                            If strRncArchivo.Length = 9 Then
+                                If Formato606.FECHA_NCF.Substring(0, 6) <> strPeriodoArchivo Then
                                     If CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) > 0 AndAlso CDbl(Formato606.TIPO_IDENTFICACION) = 2 Then
                                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " El ITBIS Retenido debe ser mayor o igual a 0.00.")
                                     End If
@@ -867,7 +860,7 @@ Partial Public Class frm_Verified
                 If Not NumeroValido(Formato606.TOTAL_MONTO_FACTURADO, 12, False, False) Then
                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Facturado:(" & Formato606.TOTAL_MONTO_FACTURADO & "), Numero NO válido")
                 Else
-                    If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                    If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
                         If Formato606.TIPO_COMPROBANTE <> 4 And Formato606.TIPO_COMPROBANTE <> 34 Then
                             dTotalMontoFact = dTotalMontoFact + CDoble(Formato606.TOTAL_MONTO_FACTURADO)
                         End If
@@ -878,7 +871,7 @@ Partial Public Class frm_Verified
                     If Not NumeroValido(Formato606.MONTO_FACTURADO_EN_SERVICIOS, 12, False, False) Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Facturado en Servicios:(" & Formato606.MONTO_FACTURADO_EN_SERVICIOS & "), Numero NO válido")
                     Else
-                        If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                        If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
                             If Formato606.TIPO_COMPROBANTE <> 4 And Formato606.TIPO_COMPROBANTE <> 34 Then
                                 dTotalMontoServicios = dTotalMontoServicios + CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS)
                             End If
@@ -889,7 +882,7 @@ Partial Public Class frm_Verified
                     If Not NumeroValido(Formato606.MONTO_FACTURADO_BIENES, 12, False, False) Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Facturado en Bienes:(" & Formato606.MONTO_FACTURADO_BIENES & "), Numero NO válido")
                     Else
-                        If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                        If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
                             If Formato606.TIPO_COMPROBANTE <> 4 And Formato606.TIPO_COMPROBANTE <> 34 Then
                                 dTotalMontoBienes = dTotalMontoBienes + CDoble(Formato606.MONTO_FACTURADO_BIENES)
                             End If
@@ -946,7 +939,7 @@ Partial Public Class frm_Verified
                             If CDoble(Formato606.ITBIS_POR_ADELANTAR) > CDoble(Formato606.ITBIS_FACTURADO) Then
                                 Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " ITBIS por Adelantar no puede ser mayor al ITBIS Facturado")
                             Else
-                                If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                                If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
                                     If Formato606.TIPO_COMPROBANTE <> 4 And Formato606.TIPO_COMPROBANTE <> 34 Then
                                         dItbisAdelantarL = dItbisAdelantarL + CDoble(Formato606.ITBIS_POR_ADELANTAR)
                                     End If
@@ -966,7 +959,7 @@ Partial Public Class frm_Verified
                         If CDoble(Formato606.PROPORCION_ITBIS) > CDoble(Formato606.ITBIS_FACTURADO) Then
                             Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " ITBIS sujeto a Proporcionalidad (Art. 349), no puede ser mayor al ITBIS Facturado")
                         Else
-                            If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                            If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
                                 If Formato606.TIPO_COMPROBANTE <> 4 And Formato606.TIPO_COMPROBANTE <> 34 Then
                                     dItbisProporcionL = dItbisProporcionL + CDoble(Formato606.PROPORCION_ITBIS)
                                 End If
@@ -984,7 +977,7 @@ Partial Public Class frm_Verified
                         If CDoble(Formato606.ITBIS_LLEVADO_AL_COSTO) > CDoble(Formato606.ITBIS_FACTURADO) Then
                             Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " ITBIS llevado al costo no puede ser mayor al ITBIS Facturado")
                         Else
-                            If Formato606.FECHA_NCF.Substring(0, 6) = strErr3 Then
+                            If Formato606.FECHA_NCF.Substring(0, 6) = strPeriodoArchivo Then
                                 If Formato606.TIPO_COMPROBANTE <> 4 And Formato606.TIPO_COMPROBANTE <> 34 Then
                                     dItbisCostoL = dItbisCostoL + CDoble(Formato606.ITBIS_LLEVADO_AL_COSTO)
                                 End If
@@ -1028,8 +1021,8 @@ Partial Public Class frm_Verified
                             Msg($"Detalle: Linea: {plinea} Monto Facturado en Bienes ({Formato606.MONTO_FACTURADO_BIENES}) no puede ser cero (0) para este tipo de retención.")
                         End If
 
-                        If (CDoble(strErr3) < 202506) Then
-                            Msg($"Detalle: Linea: {plinea} El tipo de retención indicado no es válido para este periodo ({strErr3}).")
+                        If (CDoble(strPeriodoArchivo) < 202506) Then
+                            Msg($"Detalle: Linea: {plinea} El tipo de retención indicado no es válido para este periodo ({strPeriodoArchivo}).")
                         End If
 
                     End If
@@ -1133,17 +1126,17 @@ Partial Public Class frm_Verified
                                 ' uses services. The rate comes from GETPercentTIPORETENCION_ISR
                                 ' for that type and the header period. With the 1% the type 9
                                 ' message states, goods of 5000.00 allow at most 50.00.
-                                If CDoble(Formato606.MONTO_RETENCION_RENTA) > Math.Round((CDoble(Formato606.TOTAL_MONTO_FACTURADO) * GETPercentTIPORETENCION_ISR(Formato606.TIPO_RETENCION_EN_ISR, strErr3)), 2) Then
+                                If CDoble(Formato606.MONTO_RETENCION_RENTA) > Math.Round((CDoble(Formato606.TOTAL_MONTO_FACTURADO) * GETPercentTIPORETENCION_ISR(Formato606.TIPO_RETENCION_EN_ISR, strPeriodoArchivo)), 2) Then
                                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Retención Renta:(" & Formato606.MONTO_RETENCION_RENTA & "), excede el valor esperado de acuerdo al tipo de retención indicada. ")
                                 End If
                             ElseIf CDoble(Formato606.TIPO_RETENCION_EN_ISR) = 9 Then
                                 'MONTO_RETENCION_RENTA debe ser igual a: 1% del valor registrado en MONTO_FACTURADO_EN_BIENES.
-                                If CDoble(Formato606.MONTO_RETENCION_RENTA) > Math.Round((CDoble(Formato606.MONTO_FACTURADO_BIENES) * GETPercentTIPORETENCION_ISR(Formato606.TIPO_RETENCION_EN_ISR, strErr3)), 2) Then
+                                If CDoble(Formato606.MONTO_RETENCION_RENTA) > Math.Round((CDoble(Formato606.MONTO_FACTURADO_BIENES) * GETPercentTIPORETENCION_ISR(Formato606.TIPO_RETENCION_EN_ISR, strPeriodoArchivo)), 2) Then
                                     Msg($"Detalle: Linea: {plinea}, Monto Retención Renta ({Formato606.MONTO_RETENCION_RENTA}) debe ser igual al 1% del valor registrado en el Monto Facturado en Bienes ({Formato606.MONTO_FACTURADO_BIENES}) para este tipo de retención.")
                                 End If
 
                             Else
-                                If CDoble(Formato606.MONTO_RETENCION_RENTA) > Math.Round((CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) * GETPercentTIPORETENCION_ISR(Formato606.TIPO_RETENCION_EN_ISR, strErr3)), 2) Then
+                                If CDoble(Formato606.MONTO_RETENCION_RENTA) > Math.Round((CDoble(Formato606.MONTO_FACTURADO_EN_SERVICIOS) * GETPercentTIPORETENCION_ISR(Formato606.TIPO_RETENCION_EN_ISR, strPeriodoArchivo)), 2) Then
                                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Retención Renta:(" & Formato606.MONTO_RETENCION_RENTA & "), excede el valor esperado de acuerdo al tipo de retención indicada. ")
                                 End If
                             End If
@@ -1190,8 +1183,8 @@ Partial Public Class frm_Verified
                     If CLng(Formato606.FECHA_NCF.Substring(0, 6)) < 201904 Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Fecha Comprobante (" & Formato606.FECHA_NCF & ") Debe ser una fecha válida mayor o igual al período 201904")
                     End If
-                    If (Not Formato606.RNC = strErr2) Then
-                        Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " El RNC o CÉDULA (" & Formato606.RNC & ") debe ser igual a (" & strErr2 & ")")
+                    If (Not Formato606.RNC = strRncArchivo) Then
+                        Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " El RNC o CÉDULA (" & Formato606.RNC & ") debe ser igual a (" & strRncArchivo & ")")
                     End If
 
                 End If
@@ -1215,8 +1208,8 @@ Partial Public Class frm_Verified
 
         ' plinea counts only the detail lines read before the first empty line. A trailing blank
         ' line therefore does not break the match with the header count.
-        If Not Me.plinea = Val(strErr4) Then
-            Msg("Encabezado:" & "Cantidad de Registros en el Archivo:(" & strErr4 & _
+        If Not Me.plinea = Val(strCantidadReg) Then
+            Msg("Encabezado:" & "Cantidad de Registros en el Archivo:(" & strCantidadReg & _
                 "), NO Coincide con la Cantidad Calculada:" & "(" & CStr(Me.plinea) & ").")
         End If
 
@@ -1234,7 +1227,7 @@ Partial Public Class frm_Verified
 
             Dim dSumaMontoservicioBienes As Double = dTotalMontoServicios + dTotalMontoBienes
 
-            If Val(strErr4) > 0 Then
+            If Val(strCantidadReg) > 0 Then
                 ' Same 5-unit tolerance as the per-line check, applied to the net totals after
                 ' types 4 and 34 are subtracted.
                 If Math.Abs(dTotalMontoFact - Math.Round(dSumaMontoservicioBienes, 2)) > 5 Then
@@ -1252,8 +1245,8 @@ Partial Public Class frm_Verified
                 .ITBIS_SUJETO_PROPORCION = dItbisProporcionL
                 .ITBIS_PERCIBIDO_COMPRAS = dItbisPercibidoCom
                 .ISR_PERCIBIDO_COMPRAS = dIsrPercibidoCom
-                .PERIODO = CDoble(strErr3)
-                .RNC = strErr2
+                .PERIODO = CDoble(strPeriodoArchivo)
+                .RNC = strRncArchivo
             End With
         End If
 

@@ -35,7 +35,7 @@ Partial Public Class frm_Verified
         '
         Dim PrCodInformante As String = String.Empty
         Dim PrRncCedula As String = String.Empty
-        Dim PrPeriodoXML As String = String.Empty
+        Dim PrPeriodoArchivo As String = String.Empty
         Dim PrPeriodo As String = String.Empty
         Dim PrCantidadReg As String = String.Empty
         Dim PrMonto As String = String.Empty
@@ -77,8 +77,8 @@ Partial Public Class frm_Verified
                     Msg("Encabezado:RNC/Cédula:(" + PrRncCedula + "),  NO es válido")
                 End If
             End If
-            If Not VALIDA_LENGTH(arrEncabezado(2), 6, PrPeriodoXML) Then
-                Msg("Encabezado:Periodo:(" + PrPeriodoXML + "), NO es válido")
+            If Not VALIDA_LENGTH(arrEncabezado(2), 6, PrPeriodoArchivo) Then
+                Msg("Encabezado:Periodo:(" + PrPeriodoArchivo + "), NO es válido")
             End If
             If Not VALIDA_LENGTH(arrEncabezado(3), 12, PrCantidadReg) Then
                 Msg("Encabezado:Cantidad Registros:(" + PrCantidadReg + "), NO es válido")
@@ -108,12 +108,12 @@ Partial Public Class frm_Verified
 
             'ano / mes 'valida el periodo del archivo
             If Convert.ToInt64(Periodo.Substring(0, 4)) >= 2015 Then
-                If Not ValidaFecha(PrPeriodoXML, "yyyyMM") Then
-                    Msg("Encabezado:Periodo:(" + PrPeriodoXML + "), NO es válido")
+                If Not ValidaFecha(PrPeriodoArchivo, "yyyyMM") Then
+                    Msg("Encabezado:Periodo:(" + PrPeriodoArchivo + "), NO es válido")
                 End If
             Else
-                If Not ValidaFecha(PrPeriodoXML, "yyyy") Then
-                    Msg("Encabezado:Periodo:(" + PrPeriodoXML + "), NO es válido")
+                If Not ValidaFecha(PrPeriodoArchivo, "yyyy") Then
+                    Msg("Encabezado:Periodo:(" + PrPeriodoArchivo + "), NO es válido")
                 End If
             End If
             'Valida la cantidad de Registos
@@ -122,8 +122,8 @@ Partial Public Class frm_Verified
             End If
             'NO VAMOS A VALIDA MONTOS EN EL ENCABEZADO 
             'Periodo Digitado = Periodo Archivo
-            If PrPeriodoXML <> Periodo Then
-                Msg("Encabezado:Periodo Digitado:(" + Periodo + "), NO coincide con el especificado en el archivo (" + PrPeriodoXML + ")")
+            If PrPeriodoArchivo <> Periodo Then
+                Msg("Encabezado:Periodo Digitado:(" + Periodo + "), NO coincide con el especificado en el archivo (" + PrPeriodoArchivo + ")")
             End If
             If Mid(Periodo, 1, 4) < 2007 Then
                 Msg("Encabezado:Periodo Digitado:(" + Periodo + "), Debe ser mayor o igual al 2007")
@@ -559,12 +559,12 @@ Partial Public Class frm_Verified
                             End If
                         Else
                             If NFormato607.FECHA_RETENCION.Trim.Length = 0 Then
-                                If NFormato607.FECHA_NCF.Substring(0, 4) <> PrPeriodoXML Then
-                                    Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Comprobante:(" & NFormato607.FECHA_NCF.Substring(0, 4) & "),Es Diferente Al Periodo (" & PrPeriodoXML & ")")
+                                If NFormato607.FECHA_NCF.Substring(0, 4) <> PrPeriodoArchivo Then
+                                    Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Comprobante:(" & NFormato607.FECHA_NCF.Substring(0, 4) & "),Es Diferente Al Periodo (" & PrPeriodoArchivo & ")")
                                 End If
                             Else
-                                If Mid(NFormato607.FECHA_RETENCION, 1, 4) <> PrPeriodoXML Then
-                                    Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Retención:(" & Mid(NFormato607.FECHA_RETENCION, 1, 4) & "),Es Diferente Al Periodo (" & PrPeriodoXML & ")")
+                                If Mid(NFormato607.FECHA_RETENCION, 1, 4) <> PrPeriodoArchivo Then
+                                    Msg("Detalle:Linea:" & plinea & ": El Año de Fecha Retención:(" & Mid(NFormato607.FECHA_RETENCION, 1, 4) & "),Es Diferente Al Periodo (" & PrPeriodoArchivo & ")")
                                 End If
                             End If
                         End If
@@ -755,7 +755,7 @@ Partial Public Class frm_Verified
                                 If Not ValidaFecha(NFormato607.FECHA_RETENCION, "yyyyMMdd") Then
                                     Msg("Detalle:Linea:" & plinea & ": Fecha Retención:(" & NFormato607.FECHA_RETENCION & "), NO Valida")
                                 Else
-                                    If NFormato607.FECHA_RETENCION.Substring(0, 6) <> PrPeriodoXML Then
+                                    If NFormato607.FECHA_RETENCION.Substring(0, 6) <> PrPeriodoArchivo Then
                                         Msg("Detalle:Linea:" & plinea & ": Fecha Retención:(" & NFormato607.FECHA_RETENCION & "), NO corresponde al periodo")
 
                                     End If

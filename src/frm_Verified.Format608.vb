@@ -45,11 +45,11 @@ Partial Public Class frm_Verified
         objArchivo.Close()
         Dim ARLinea(20) As String
 
-        Dim NFila As String
+        Dim CodArchivo As String
         Dim NCedula As String
-        Dim TotalR As String
+        Dim PeriodoArchivo As String
         Dim strNCF As String
-        Dim strPeriodo As String
+        Dim CantidadReg As String
 
         Dim Filtro As New System.Collections.ArrayList
         Dim Coleccion As New System.Collections.Hashtable
@@ -72,26 +72,26 @@ Partial Public Class frm_Verified
                 Msg("Encabezado:La Longitud del encabezado :(" & StrLinea.Length & "), Debe Tener 26 caracteres ")
                 GoTo FIN
             End If
-            NFila = StrLinea.Substring(0, 3)
+            CodArchivo = StrLinea.Substring(0, 3)
             NCedula = StrLinea.Substring(3, 11)
-            TotalR = StrLinea.Substring(14, 6)
-            strPeriodo = StrLinea.Substring(20, 6)
+            PeriodoArchivo = StrLinea.Substring(14, 6)
+            CantidadReg = StrLinea.Substring(20, 6)
         Else
             If StrLinea.Length <> 24 Then
                 Msg("Encabezado:La Longitud del encabezado :(" & StrLinea.Length & "), Debe Tener 24 caracteres ")
                 GoTo FIN
             End If
-            NFila = StrLinea.Substring(0, 3)
+            CodArchivo = StrLinea.Substring(0, 3)
             NCedula = StrLinea.Substring(3, 11)
-            TotalR = StrLinea.Substring(14, 4)
-            strPeriodo = StrLinea.Substring(18, 6)
+            PeriodoArchivo = StrLinea.Substring(14, 4)
+            CantidadReg = StrLinea.Substring(18, 6)
         End If
 
 
         ' A wrong report code ends the check at once. Other header errors are only listed and
         ' checking goes on.
-        If NFila <> "608" Then
-            Msg("Encabezado:Codigo Inf. en el Archivo:(" & NFila & "), No Corresponde al Selecionado ->608")
+        If CodArchivo <> "608" Then
+            Msg("Encabezado:Codigo Inf. en el Archivo:(" & CodArchivo & "), No Corresponde al Selecionado ->608")
             Exit Sub
         End If
 
@@ -103,30 +103,28 @@ Partial Public Class frm_Verified
             Msg("Encabezado:RNC/Cédula:(" & NCedula & "), NO Coincide con el Usuario Conectado")
         End If
 
-        ' TotalR holds the header period, so its date format follows the same 201501 split as the
-        ' layout.
+        ' The header period's date format follows the same 201501 split as the layout.
         If Periodo >= 201501 Then
-            If ValidaFecha(TotalR, "yyyyMM") = False Then
-                Msg("Encabezado:Periodo:(" & TotalR & "), NO es válido")
+            If ValidaFecha(PeriodoArchivo, "yyyyMM") = False Then
+                Msg("Encabezado:Periodo:(" & PeriodoArchivo & "), NO es válido")
             End If
         Else
-            If ValidaFecha(TotalR, "yyyy") = False Then
-                Msg("Encabezado:Periodo:(" & TotalR & "), NO es válido")
+            If ValidaFecha(PeriodoArchivo, "yyyy") = False Then
+                Msg("Encabezado:Periodo:(" & PeriodoArchivo & "), NO es válido")
             End If
         End If
 
 
-        ' strPeriodo holds the header record count, not a period.
-        If NumeroValido(strPeriodo, 6) = False Then
-            Msg("Encabezado:Cantidad Registros:(" & strPeriodo & "), NO es un numero válido")
+        If NumeroValido(CantidadReg, 6) = False Then
+            Msg("Encabezado:Cantidad Registros:(" & CantidadReg & "), NO es un numero válido")
         End If
 
-        If TotalR <> Periodo Then
-            Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO conincide con el especificado en el archivo (" & TotalR & ")")
+        If PeriodoArchivo <> Periodo Then
+            Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO conincide con el especificado en el archivo (" & PeriodoArchivo & ")")
         End If
 
-        If Val(TotalR) < 2007 Then
-            Msg("Encabezado:Periodo:(" & TotalR & "), Debe ser mayor o igual al 2007")
+        If Val(PeriodoArchivo) < 2007 Then
+            Msg("Encabezado:Periodo:(" & PeriodoArchivo & "), Debe ser mayor o igual al 2007")
         End If
 
         Filtro.Add("Control")
@@ -163,13 +161,13 @@ Partial Public Class frm_Verified
                 If Periodo >= 201501 Then
                     ' The voucher's year/month, or year before 2015, must equal the header period
                     ' exactly, not just stay below it.
-                    If ARLinea(1).Substring(0, 6) <> TotalR Then
-                        Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & ARLinea(1) & "), No puede ser mayor al Periodo (" & (TotalR) & ")")
+                    If ARLinea(1).Substring(0, 6) <> PeriodoArchivo Then
+                        Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & ARLinea(1) & "), No puede ser mayor al Periodo (" & (PeriodoArchivo) & ")")
                     End If
 
                 Else
-                    If ARLinea(1).Substring(0, 4) <> TotalR Then
-                        Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & ARLinea(1) & "), No puede ser mayor al Periodo (" & (TotalR) & ")")
+                    If ARLinea(1).Substring(0, 4) <> PeriodoArchivo Then
+                        Msg("Detalle:Linea:" & plinea & ": El Año/Mes de Fecha Comprobante:(" & ARLinea(1) & "), No puede ser mayor al Periodo (" & (PeriodoArchivo) & ")")
                     End If
                 End If
 
@@ -187,7 +185,7 @@ Partial Public Class frm_Verified
         Next
 
         ' The comparison is numeric, so a count of "000012" matches 12 lines.
-        If plinea <> Val(strPeriodo) Then Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strPeriodo & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
+        If plinea <> Val(CantidadReg) Then Msg("Encabezado:Cantidad de Registros en el Archivo:(" & CantidadReg & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
 
 FIN:
 
@@ -206,10 +204,10 @@ FIN:
         Dim AR() As String = IO.File.ReadAllLines(Trim(txtpath.Text))
         Dim ARLinea(20) As String
 
-        Dim NFila As String = String.Empty
+        Dim CodArchivo As String = String.Empty
         Dim NCedula As String = String.Empty
-        Dim TotalR As String = String.Empty
-        Dim strPeriodo As String = String.Empty
+        Dim PeriodoArchivo As String = String.Empty
+        Dim CantidadReg As String = String.Empty
 
         Dim Filtro As New System.Collections.ArrayList
         Dim BanNCF As Boolean = False
@@ -231,8 +229,8 @@ FIN:
             Exit Sub
         End If
 
-        If Not VALIDA_LENGTH(arrayEncabezado(0), 3, NFila) Then
-            Msg("Encabezado:Codigo Inf. en el Archivo:(" & NFila & "), Incorrecto")
+        If Not VALIDA_LENGTH(arrayEncabezado(0), 3, CodArchivo) Then
+            Msg("Encabezado:Codigo Inf. en el Archivo:(" & CodArchivo & "), Incorrecto")
         End If
 
         If Not VALIDA_LENGTH(arrayEncabezado(1), 11, NCedula) Then
@@ -244,20 +242,20 @@ FIN:
 
         End If
 
-        If Not VALIDA_LENGTH(arrayEncabezado(2), 6, TotalR) Then
+        If Not VALIDA_LENGTH(arrayEncabezado(2), 6, PeriodoArchivo) Then
             If String.IsNullOrEmpty(arrayEncabezado(2)) Then
                 Msg("Encabezado:Periodo: NO puede estar vacío")
             Else
-                Msg("Encabezado:Periodo:(" & TotalR & "), NO es válido")
+                Msg("Encabezado:Periodo:(" & PeriodoArchivo & "), NO es válido")
             End If
         End If
 
-        If Not VALIDA_LENGTH(arrayEncabezado(3), 6, strPeriodo) Then
-            Msg("Encabezado:Cantidad Registros:(" & strPeriodo & "), NO es válido")
+        If Not VALIDA_LENGTH(arrayEncabezado(3), 6, CantidadReg) Then
+            Msg("Encabezado:Cantidad Registros:(" & CantidadReg & "), NO es válido")
         End If
 
-        If NFila <> "608" Then
-            Msg("Encabezado:Codigo Inf. en el Archivo:(" & NFila & "), No Corresponde al Selecionado ->608")
+        If CodArchivo <> "608" Then
+            Msg("Encabezado:Codigo Inf. en el Archivo:(" & CodArchivo & "), No Corresponde al Selecionado ->608")
         End If
 
         If RncValido(NCedula, True) = False Then
@@ -268,36 +266,36 @@ FIN:
             Msg("Encabezado:RNC/Cédula:(" & NCedula & "), NO Coincide con el Usuario Conectado")
         End If
 
-        If NumeroValido(strPeriodo, 6, False, False) = False Then
-            Msg("Encabezado:Cantidad Registros:(" & strPeriodo & "), NO es un numero válido")
+        If NumeroValido(CantidadReg, 6, False, False) = False Then
+            Msg("Encabezado:Cantidad Registros:(" & CantidadReg & "), NO es un numero válido")
         End If
 
         ' The 2015 split uses the entered period's year, not the file's. Periodo needs at least
         ' four numeric characters.
         If Convert.ToInt64(Periodo.Substring(0, 4)) >= 2015 Then
-            If ValidaFecha(TotalR, "yyyyMM") = False Then
-                Msg("Encabezado:Periodo:(" & TotalR & "), NO es válido")
+            If ValidaFecha(PeriodoArchivo, "yyyyMM") = False Then
+                Msg("Encabezado:Periodo:(" & PeriodoArchivo & "), NO es válido")
             End If
         Else
-            If ValidaFecha(TotalR, "yyyy") = False Then
-                Msg("Encabezado:Periodo:(" & TotalR & "), NO es válido")
+            If ValidaFecha(PeriodoArchivo, "yyyy") = False Then
+                Msg("Encabezado:Periodo:(" & PeriodoArchivo & "), NO es válido")
             End If
         End If
 
         ' A 4-character period is compared whole. A 6-character period before 2015 is compared by
         ' year only. Any other length skips the comparison.
         If Len(Trim(Periodo)) = 4 Then
-            If TotalR <> Periodo Then
-                Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & TotalR & ")")
+            If PeriodoArchivo <> Periodo Then
+                Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & PeriodoArchivo & ")")
             End If
         ElseIf Len(Trim(Periodo)) = 6 Then
             If Convert.ToInt64(Periodo.Substring(0, 4)) < 2015 Then
-                If TotalR <> Mid(Trim(Periodo), 1, 4) Then
-                    Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & TotalR & ")")
+                If PeriodoArchivo <> Mid(Trim(Periodo), 1, 4) Then
+                    Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & PeriodoArchivo & ")")
                 End If
             Else
-                If TotalR <> Periodo Then
-                    Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & TotalR & ")")
+                If PeriodoArchivo <> Periodo Then
+                    Msg("Encabezado:Periodo Digitado:(" & Periodo & "), NO coincide con el especificado en el archivo (" & PeriodoArchivo & ")")
                 End If
             End If
         End If
@@ -306,7 +304,7 @@ FIN:
         Dim D608 As DetailEnvios.SFormato608 = Nothing
 
         Dim tipoComprobantePeriodoNuevo As Integer = PeriodoNuevoTipo
-        strPeriodo = strPeriodo.Trim
+        CantidadReg = CantidadReg.Trim
         Filtro.Add("Control")
 
         For X As Integer = 1 To AR.Length - 1
@@ -412,8 +410,8 @@ FIN:
                 End If
             End If
         Next
-        If plinea <> Val(strPeriodo) Then
-            Msg("Encabezado:Cantidad de Registros en el Archivo:(" & strPeriodo & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
+        If plinea <> Val(CantidadReg) Then
+            Msg("Encabezado:Cantidad de Registros en el Archivo:(" & CantidadReg & "), NO Coincide con la Cantidad Calculada:(" & plinea & ").")
         End If
     End Sub
 
