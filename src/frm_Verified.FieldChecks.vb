@@ -621,7 +621,7 @@ Partial Public Class frm_Verified
     ''' <summary>
     ''' Returns True for zero and positive values, False only below zero.
     ''' </summary>
-    Public Function Numero_Negativo(ByVal dbNumber As Double) As Boolean
+    Public Function Numero_NoNegativo(ByVal dbNumber As Double) As Boolean
         Dim bReturn As Boolean = True
         If dbNumber < 0 Then
             bReturn = False

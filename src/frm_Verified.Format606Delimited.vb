@@ -1035,9 +1035,7 @@ Partial Public Class frm_Verified
                     If NumeroValido(Formato606.IMPUESTO_SELECTIVO_AL_CONSUMO, 12, False, False) = False Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Impuesto Selectivo al Consumo:(" & Formato606.IMPUESTO_SELECTIVO_AL_CONSUMO & "), NO válido")
                     Else
-                        ' Numero_Negativo returning True is the accepted case. False is what gets
-                        ' reported as a negative amount.
-                        If Numero_Negativo(Convert.ToDouble(CDec(Formato606.IMPUESTO_SELECTIVO_AL_CONSUMO))) Then
+                        If Numero_NoNegativo(Convert.ToDouble(CDec(Formato606.IMPUESTO_SELECTIVO_AL_CONSUMO))) Then
 
                         Else
                             Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Impuesto Selectivo al Consumo:(" & Formato606.IMPUESTO_SELECTIVO_AL_CONSUMO & "), no puede ser negativo ")
@@ -1050,7 +1048,7 @@ Partial Public Class frm_Verified
                     If NumeroValido(Formato606.OTROS_IMPUESTOS_TASAS, 12, False, False) = False Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " OTROS Impuestos/Tasas:(" & Formato606.OTROS_IMPUESTOS_TASAS & "), NO válido")
                     Else
-                        If Numero_Negativo(Convert.ToDouble(CDec(Formato606.OTROS_IMPUESTOS_TASAS))) Then
+                        If Numero_NoNegativo(Convert.ToDouble(CDec(Formato606.OTROS_IMPUESTOS_TASAS))) Then
 
                         Else
                             Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " OTROS Impuestos/Tasas:(" & Formato606.OTROS_IMPUESTOS_TASAS & "), no puede ser negativo ")
@@ -1062,7 +1060,7 @@ Partial Public Class frm_Verified
                     If NumeroValido(Formato606.MONTO_PROPINA_LEGAL, 12, False, False) = False Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Monto Propina Legal:(" & Formato606.MONTO_PROPINA_LEGAL & "), NO válido")
                     Else
-                        If Numero_Negativo(Convert.ToDouble(CDec(Formato606.MONTO_PROPINA_LEGAL))) Then
+                        If Numero_NoNegativo(Convert.ToDouble(CDec(Formato606.MONTO_PROPINA_LEGAL))) Then
                             ' The tip may be at most 10% of the total invoiced. A total of 1000.00
                             ' allows up to 100.00.
                             If (CDoble(Formato606.MONTO_PROPINA_LEGAL) > (CDoble(Formato606.TOTAL_MONTO_FACTURADO) * 0.1)) Then

@@ -583,20 +583,20 @@ Partial Public Class frm_Verified
                             ' with any other RNC is reported and not added. A negative type 12
                             ' amount skips this branch and reaches the "no puede ser negativo"
                             ' message below.
-                            If Numero_Negativo(NFormato607.MONTO_FACTURADO) And NFormato607.TIPO_COMPROBANTE = 12 Then
+                            If Numero_NoNegativo(NFormato607.MONTO_FACTURADO) And NFormato607.TIPO_COMPROBANTE = 12 Then
                                 If Trim(NFormato607.RNC) = Trim(PrRncCedula) Then
                                     PrMontofacturado += NFormato607.MONTO_FACTURADO
                                 Else
                                     Msg("Detalle:Linea:" & plinea & " Para Comprobante Unico de Ingreso El Rnc/Cédula: (" & NFormato607.RNC & ") debe ser de quien reporta")
                                 End If
                             Else
-                                ' When Numero_Negativo returns False, the line is reported as
+                                ' When Numero_NoNegativo returns False, the line is reported as
                                 ' negative and its amount is not summed. Accepted types are added
                                 ' in full when there is no retention date. With a retention date,
                                 ' they are added only if the NCF date's year/month equals
                                 ' PrPeriodo. When PrPeriodo is empty, such lines are never added.
                                 ' Type 4 is subtracted when SumarMontosTIPOVALIDO rejects it.
-                                If Numero_Negativo(NFormato607.MONTO_FACTURADO) Then
+                                If Numero_NoNegativo(NFormato607.MONTO_FACTURADO) Then
                                     'sumo el monto facturado 
                                     If NFormato607.NCF.Substring(0, 1).ToUpper = "B" Then
                                         If SumarMontosTIPOVALIDO(NFormato607.TIPO_COMPROBANTE) Then
@@ -639,7 +639,7 @@ Partial Public Class frm_Verified
                                 Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & NFormato607.ITBIS_FACTURADO & "), NO válido")
                             End If
                         Else
-                            If Numero_Negativo(NFormato607.ITBIS_FACTURADO) = True Then
+                            If Numero_NoNegativo(NFormato607.ITBIS_FACTURADO) = True Then
                                 If NFormato607.NCF.Substring(0, 1).ToUpper = "B" Then
                                     If SumarMontosTIPOVALIDO(NFormato607.TIPO_COMPROBANTE) Then
                                         If NFormato607.FECHA_RETENCION.Length = 0 Then
@@ -656,7 +656,7 @@ Partial Public Class frm_Verified
                                         ' PrValorResumen collects MONTO_FACTURADO from lines whose
                                         ' type SumarMontosTIPOVALIDO rejects, type 4 included, but
                                         ' only when ITBIS Facturado is numeric and passes
-                                        ' Numero_Negativo. It is subtracted from PrMontofacturado
+                                        ' Numero_NoNegativo. It is subtracted from PrMontofacturado
                                         ' after the loop when pValidaTotales is set.
                                         PrValorResumen += NFormato607.MONTO_FACTURADO
                                     End If
@@ -691,9 +691,9 @@ Partial Public Class frm_Verified
                                 If Not NumeroValido(NFormato607.ITBIS_RETENIDO_TERCEROS, 12, False, False) Then
                                     Msg("Detalle:Linea:" & plinea & " ITBIS Retenido por Terceros:(" & NFormato607.ITBIS_RETENIDO_TERCEROS & "), NO válido")
                                 Else
-                                    ' When Numero_Negativo returns False, the value is reported as
+                                    ' When Numero_NoNegativo returns False, the value is reported as
                                     ' negative and not summed.
-                                    If Not Numero_Negativo(CDoble(NFormato607.ITBIS_RETENIDO_TERCEROS)) Then
+                                    If Not Numero_NoNegativo(CDoble(NFormato607.ITBIS_RETENIDO_TERCEROS)) Then
                                         Msg("Detalle:Linea:" & plinea & " ITBIS Retenido por Terceros:(" & NFormato607.ITBIS_RETENIDO_TERCEROS & "), no puede ser negativo ")
                                     Else
 
@@ -733,7 +733,7 @@ Partial Public Class frm_Verified
                                 If Not NumeroValido(NFormato607.RETENCION_RENTA_TERCEROS, 12, False, False) Then
                                     Msg("Detalle:Linea:" & plinea & " Retención Renta por Terceros:(" & NFormato607.RETENCION_RENTA_TERCEROS & "), NO válido")
                                 Else
-                                    If Not Numero_Negativo(NFormato607.RETENCION_RENTA_TERCEROS) Then
+                                    If Not Numero_NoNegativo(NFormato607.RETENCION_RENTA_TERCEROS) Then
                                         Msg("Detalle:Linea:" & plinea & " Retención Renta por Terceros:(" & NFormato607.RETENCION_RENTA_TERCEROS & "), no puede ser negativo ")
                                     Else
 
@@ -785,7 +785,7 @@ Partial Public Class frm_Verified
                                 If Not NumeroValido(NFormato607.IMPUESTO_SELECTIVO_AL_CONSUMO, 12, False, False) Then
                                     Msg("Detalle:Linea:" & plinea & " Impuesto Selectivo al Consumo:(" & NFormato607.IMPUESTO_SELECTIVO_AL_CONSUMO & "), NO válido")
                                 Else
-                                    If Not Numero_Negativo(NFormato607.IMPUESTO_SELECTIVO_AL_CONSUMO) Then
+                                    If Not Numero_NoNegativo(NFormato607.IMPUESTO_SELECTIVO_AL_CONSUMO) Then
                                         Msg("Detalle:Linea:" & plinea & " Impuesto Selectivo al Consumo:(" & NFormato607.IMPUESTO_SELECTIVO_AL_CONSUMO & "), no puede ser negativo ")
                                     Else
                                         If SumarMontosTIPOVALIDO(NFormato607.TIPO_COMPROBANTE) Then
@@ -802,7 +802,7 @@ Partial Public Class frm_Verified
                                 If Not NumeroValido(NFormato607.OTROS_IMPUESTOS_TASAS, 12, False, False) Then
                                     Msg("Detalle:Linea:" & plinea & " OTROS Impuestos/Tasas:(" & NFormato607.OTROS_IMPUESTOS_TASAS & "), NO válido")
                                 Else
-                                    If Not Numero_Negativo(NFormato607.OTROS_IMPUESTOS_TASAS) Then
+                                    If Not Numero_NoNegativo(NFormato607.OTROS_IMPUESTOS_TASAS) Then
                                         Msg("Detalle:Linea:" & plinea & " OTROS Impuestos/Tasas:(" & NFormato607.OTROS_IMPUESTOS_TASAS & "), no puede ser negativo ")
                                     Else
                                         If SumarMontosTIPOVALIDO(NFormato607.TIPO_COMPROBANTE) Then
@@ -820,7 +820,7 @@ Partial Public Class frm_Verified
                                 If Not NumeroValido(NFormato607.MONTO_PROPINA_LEGAL, 12, False, False) Then
                                     Msg("Detalle:Linea:" & plinea & " Monto Propina Legal:(" & NFormato607.MONTO_PROPINA_LEGAL & "), NO válido")
                                 Else
-                                    If Not Numero_Negativo(NFormato607.MONTO_PROPINA_LEGAL) Then
+                                    If Not Numero_NoNegativo(NFormato607.MONTO_PROPINA_LEGAL) Then
                                         Msg("Detalle:Linea:" & plinea & " Monto Propina Legal:(" & NFormato607.MONTO_PROPINA_LEGAL & "), no puede ser negativo ")
                                     Else
                                         If SumarMontosTIPOVALIDO(NFormato607.TIPO_COMPROBANTE) Then
@@ -886,9 +886,9 @@ Partial Public Class frm_Verified
                                         Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & NFormato607.ITBIS_FACTURADO & "), NO es válido si el Monto Facturado es negativo")
                                     End If
                                 Else
-                                    If Numero_Negativo(NFormato607.MONTO_FACTURADO) Then
+                                    If Numero_NoNegativo(NFormato607.MONTO_FACTURADO) Then
                                         ' ITBIS may not exceed the billed amount. The percentage
-                                        ' ceiling runs only when Numero_Negativo accepts the
+                                        ' ceiling runs only when Numero_NoNegativo accepts the
                                         ' amount.
                                         If CDoble(NFormato607.ITBIS_FACTURADO) > CDoble(NFormato607.MONTO_FACTURADO) Then
                                             Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & NFormato607.ITBIS_FACTURADO & "), NO Puede ser Mayor que el Monto Facturado (" & NFormato607.MONTO_FACTURADO & ") ")
@@ -929,7 +929,7 @@ Partial Public Class frm_Verified
                                         Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & NFormato607.ITBIS_FACTURADO & "), NO es válido si el Monto Facturado es negativo")
                                     End If
                                 Else
-                                    If Numero_Negativo(NFormato607.MONTO_FACTURADO) Then
+                                    If Numero_NoNegativo(NFormato607.MONTO_FACTURADO) Then
                                         If CDoble(NFormato607.ITBIS_FACTURADO) > CDoble(NFormato607.MONTO_FACTURADO) Then
                                             Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & NFormato607.ITBIS_FACTURADO & "), NO Puede ser Mayor que el Monto Facturado (" & NFormato607.MONTO_FACTURADO & ") ")
                                         End If

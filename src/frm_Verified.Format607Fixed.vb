@@ -307,9 +307,7 @@ Partial Public Class frm_Verified
                 If Not NumeroValido(Arr(5), 12) Then
                     Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & Arr(5) & "), NO válido")
                 Else
-                    ' In the code, a True result from Numero_Negativo is the accepted case that
-                    ' gets summed. False is reported as negative.
-                    If Numero_Negativo(CDbl(Arr(5))) Then
+                    If Numero_NoNegativo(CDbl(Arr(5))) Then
                         ' Type 04 amounts are subtracted and all other types are added. For
                         ' example, a type 01 line of 100 and a type 04 line of 30 total 70.
                         If CDoble(Arr(2).Substring(9, 2)) = 4 Then
@@ -327,17 +325,17 @@ Partial Public Class frm_Verified
                 If Not NumeroValido(Arr(6), 12) Then
                     Msg("Detalle:Linea:" & plinea & " Monto Facturado:(" & Arr(6) & "), Numero NO válido")
                 Else
-                    ' A type 12 amount that fails Numero_Negativo is not reported as negative
+                    ' A type 12 amount that fails Numero_NoNegativo is not reported as negative
                     ' here. It is added to the total when the line carries the reporter's
                     ' RNC/Cédula, and otherwise reported as having the wrong RNC.
-                    If Not Numero_Negativo(CDbl(Arr(6))) And CDoble(Arr(2).Substring(9, 2)) = 12 Then
+                    If Not Numero_NoNegativo(CDbl(Arr(6))) And CDoble(Arr(2).Substring(9, 2)) = 12 Then
                         If Trim(Arr(0)) = Trim(RncEmisor) Then
                             TotaMonto = TotaMonto + CDbl(Arr(6))
                         Else
                             Msg("Detalle:Linea:" & plinea & " Para Comprobante Unico de Ingreso El Rnc/Cédula: (" & Arr(0) & ") debe ser de quien reporta")
                         End If
                     Else
-                        If Numero_Negativo(CDbl(Arr(6))) Then
+                        If Numero_NoNegativo(CDbl(Arr(6))) Then
                             If CDoble(Arr(2).Substring(9, 2)) = 4 Then
                                 TotaMonto = TotaMonto - CDbl(Arr(6))
                             Else
@@ -356,7 +354,7 @@ Partial Public Class frm_Verified
                             Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & Arr(5) & "), NO es válido si el Monto Facturado es negativo")
                         End If
                     Else
-                        If Numero_Negativo(CDbl(Arr(6))) Then
+                        If Numero_NoNegativo(CDbl(Arr(6))) Then
                             If CDoble(Arr(5)) > CDoble(Arr(6)) Then Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & Arr(5) & "), NO Puede ser Mayor que el Monto Facturado (" & Arr(6) & ") ")
 
                             ' For receipts dated before 2013, ITBIS may exceed 16% of the amount
