@@ -637,7 +637,7 @@ Partial Public Class frm_Verified
         ' The 607 layout depends on the period. Val reads a partial entry such as "2018" as 2018,
         ' which is below 201805, so the totals stay visible until all six digits are typed.
         If Val(Mid(Trim(cbFormato.Text), 1, 3)) = 607 Then
-            If Val(txtPeriodo.Text) >= 201805 Then
+            If Val(txtPeriodo.Text) >= PeriodoNuevoTipo Then
                 Me.Label4.Visible = False
                 Me.Label6.Visible = False
                 Me.txtITBIFac.Visible = False

@@ -57,9 +57,6 @@ Partial Public Class frm_Verified
         ' Vouchers dated before this date are held to the 16% ITBIS cap; later ones to 18%.
         Dim _FechaPrimerPeriodo As New Date(2013, 1, 1)
 
-        Dim intPeriodoNuevoTipo As Integer
-        ' Earliest yyyyMM accepted for an e-NCF voucher date.
-        Dim intPeriodoNuevoTipo_2 As Integer = PeriodoTipoENCFs
         Dim _strMensajeSalida As String = String.Empty
 
         _Msg.Append("0")
@@ -146,8 +143,6 @@ Partial Public Class frm_Verified
         ' where no branch runs it keeps the previous line's value.
         Dim Formato606 As New DetailEnvios.SFormato606
         Dim activarContinue As Boolean = False
-
-        intPeriodoNuevoTipo = PeriodoNuevoTipo
 
         Me.plinea = 0
 
@@ -268,20 +263,20 @@ Partial Public Class frm_Verified
 
 
                 ' The first letter of the NCF decides which cut-off applies to its voucher month.
-                ' "B" must be on or after intPeriodoNuevoTipo, and "E" on or after
-                ' intPeriodoNuevoTipo_2. Any other prefix must be before intPeriodoNuevoTipo, and
+                ' "B" must be on or after PeriodoNuevoTipo, and "E" on or after
+                ' PeriodoTipoENCFs. Any other prefix must be before PeriodoNuevoTipo, and
                 ' once the declared period reaches that cut-off such a line also needs a payment
                 ' date. The yyyyMM of the voucher date is compared as a number, so 20190315
                 ' becomes 201903.
                 If Formato606.NCF.Substring(0, 1).ToUpper() = "B" Then
 
-                    If Convert.ToInt64(Formato606.FECHA_NCF.Substring(0, 6)) < intPeriodoNuevoTipo Then
+                    If Convert.ToInt64(Formato606.FECHA_NCF.Substring(0, 6)) < PeriodoNuevoTipo Then
                         Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "NCF NO válido para este periodo: " & Periodo)
                     End If
 
                 ElseIf Formato606.NCF.Substring(0, 1).ToUpper() = "E" Then
 
-                    If Convert.ToInt64(Formato606.FECHA_NCF.Substring(0, 6)) < intPeriodoNuevoTipo_2 Then
+                    If Convert.ToInt64(Formato606.FECHA_NCF.Substring(0, 6)) < PeriodoTipoENCFs Then
                         Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "e-NCF NO válido para este periodo: " & Periodo)
                     End If
 
@@ -290,10 +285,10 @@ Partial Public Class frm_Verified
                     If String.IsNullOrEmpty(Formato606.FECHA_NCF) Then
                         Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "FECHA NCF NO puede ser en blanco")
                     Else
-                        If Convert.ToInt64(Formato606.FECHA_NCF.Substring(0, 6)) >= intPeriodoNuevoTipo Then
+                        If Convert.ToInt64(Formato606.FECHA_NCF.Substring(0, 6)) >= PeriodoNuevoTipo Then
                             Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "NCF NO válido para este periodo: " & Periodo)
                         Else
-                            If CType(Periodo, Integer) >= intPeriodoNuevoTipo Then
+                            If CType(Periodo, Integer) >= PeriodoNuevoTipo Then
                                 If String.IsNullOrEmpty(Formato606.FECHA_PAGO_STR) Then
                                     Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "NCF NO válido para este periodo: " & Periodo)
                                 End If
@@ -1178,7 +1173,7 @@ Partial Public Class frm_Verified
                     If CDoble(Formato606.MONTO_PROPINA_LEGAL) <> 0 Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Este tipo de comprobante no requiere (Monto Propina Legal)")
                     End If
-                    If CLng(Formato606.FECHA_NCF.Substring(0, 6)) < 201904 Then
+                    If CLng(Formato606.FECHA_NCF.Substring(0, 6)) < vPeriodoInicioNCF16_17 Then
                         Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & " Fecha Comprobante (" & Formato606.FECHA_NCF & ") Debe ser una fecha válida mayor o igual al período 201904")
                     End If
                     If (Not Formato606.RNC = strRncArchivo) Then

@@ -29,7 +29,6 @@ Partial Public Class frm_Verified
         Dim dListaEstados As New System.Collections.SortedList
         Dim strResp As String
         Dim FechaInicio As Date = New Date(2013, 1, 1)
-        Dim PeriodoNuevaTipoNCF As Integer = PeriodoNuevoTipo
         Dim dbTotalRenta As Double = 0
         strResp = ""
         _Msg.Append("0")
@@ -107,13 +106,13 @@ Partial Public Class frm_Verified
                 'TipoBienesServicio
                 If TipoBienesServicios_606(FacDetails(2)) = False Then Msg("Detalle:Linea: " & plinea & ":Tipo Bien:(" & FacDetails(2) & "), NO es válido ")
                 ' The first six characters of the receipt date are compared as yyyyMM against
-                ' PeriodoNuevaTipoNCF. An NCF starting with "B" needs a month at or after it; any
+                ' PeriodoNuevoTipo. An NCF starting with "B" needs a month at or after it; any
                 ' other NCF needs a month before it. Example: date 20180430 gives 201804, which is
                 ' below 201805, so a "B" NCF is reported.
                 If Mid(FacDetails(3), 1, 1).ToUpper = "B" Then
-                    If Convert.ToInt64(FacDetails(5).Substring(0, 6)) < PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
+                    If Convert.ToInt64(FacDetails(5).Substring(0, 6)) < PeriodoNuevoTipo Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                 Else
-                    If Convert.ToInt64(FacDetails(5).Substring(0, 6)) >= PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
+                    If Convert.ToInt64(FacDetails(5).Substring(0, 6)) >= PeriodoNuevoTipo Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                 End If
                 ''Valida NCF Repetido +++
                 If ValidaNCF(strRncEncabez.Trim, FacDetails(0).Trim, FacDetails(3).Trim, 606, strResp, 1) Then Msg("Detalle:Linea: " & plinea & ":" & strResp)
@@ -169,8 +168,8 @@ Partial Public Class frm_Verified
                                                     End If
                                                     ' For a modified document that does not start with
                                                     ' "B", the payment date's yyyyMM must be before
-                                                    ' PeriodoNuevaTipoNCF.
-                                                    If Val(FacDetails(6).Substring(0, 6)) >= PeriodoNuevaTipoNCF Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
+                                                    ' PeriodoNuevoTipo.
+                                                    If Val(FacDetails(6).Substring(0, 6)) >= PeriodoNuevoTipo Then Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                                                 End If
                                             End If
                                         End If

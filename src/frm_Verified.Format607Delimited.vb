@@ -48,7 +48,6 @@ Partial Public Class frm_Verified
         ' Cutover date for the ITBIS ceiling check: NCF dates before it use 16% of the amount, and
         ' dates on or after it use 18% of amount plus Impuesto Selectivo.
         Dim cFechaUltimoCambioImpuesto As Date = #1/1/2013#
-        Dim PeriodoFiltrado As Integer
         Dim Existen_errores As Boolean = False
         '
         PrPeriodo = ""
@@ -144,9 +143,6 @@ Partial Public Class frm_Verified
             If Periodo >= PrNuevoPeriodo Then
                 PrMontoDeclarado = PrMontoDeclarado2
             End If
-            ' PeriodoFiltrado is the year/month (yyyyMM) that separates the two NCF series in the
-            ' check at the top of each line.
-            PeriodoFiltrado = PeriodoNuevoTipo
             ' One instance is reused for every line. All 23 fields are reassigned per line, and
             ' TIPO_COMPROBANTE is recomputed before any use.
             Dim NFormato607 As New DetailEnvios.SFormato607
@@ -229,11 +225,11 @@ Partial Public Class frm_Verified
                     Else
                         'validar la fecha del Comprobante
                         If NFormato607.NCF.Substring(0, 1).ToUpper = "B" Then
-                            If Convert.ToInt64(NFormato607.FECHA_NCF.Substring(0, 6)) < PeriodoFiltrado Then
+                            If Convert.ToInt64(NFormato607.FECHA_NCF.Substring(0, 6)) < PeriodoNuevoTipo Then
                                 Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                             End If
                         Else
-                            If Convert.ToInt64(NFormato607.FECHA_NCF.Substring(0, 6)) >= PeriodoFiltrado Then
+                            If Convert.ToInt64(NFormato607.FECHA_NCF.Substring(0, 6)) >= PeriodoNuevoTipo Then
                                 Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                             End If
                         End If
@@ -1009,7 +1005,7 @@ Partial Public Class frm_Verified
                                 Msg("Detalle:Linea:" & plinea & " Este tipo de comprobante no requiere (Monto Propina Legal)")
                             End If
                             'valida que el año y mes sea por lo menos a partir de abril de 2019
-                            If CLng(NFormato607.FECHA_NCF.Substring(0, 6)) < 201904 Then
+                            If CLng(NFormato607.FECHA_NCF.Substring(0, 6)) < vPeriodoInicioNCF16_17 Then
                                 Msg("Detalle:Linea:" & plinea & " Fecha Comprobante (" & NFormato607.FECHA_NCF & ") Debe ser una fecha válida mayor o igual al período 201904")
                             End If
                         End If

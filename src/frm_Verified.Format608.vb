@@ -303,7 +303,6 @@ FIN:
         Dim ArrOr() As String
         Dim D608 As DetailEnvios.SFormato608 = Nothing
 
-        Dim tipoComprobantePeriodoNuevo As Integer = PeriodoNuevoTipo
         CantidadReg = CantidadReg.Trim
         Filtro.Add("Control")
 
@@ -356,11 +355,11 @@ FIN:
                 ' NCFs before it. For example, a B voucher dated 20180430 gives 201804 < 201805
                 ' and is reported.
                 If D608.NCF.Substring(0, 1).ToUpper = "B" Then
-                    If Val(Mid(D608.FECHA_NCF, 1, 6)) < tipoComprobantePeriodoNuevo Then
+                    If Val(Mid(D608.FECHA_NCF, 1, 6)) < PeriodoNuevoTipo Then
                         Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                     End If
                 Else
-                    If Val(Mid(D608.FECHA_NCF, 1, 6)) >= tipoComprobantePeriodoNuevo Then
+                    If Val(Mid(D608.FECHA_NCF, 1, 6)) >= PeriodoNuevoTipo Then
                         Msg("Detalle:Linea: " & plinea & ":NCF NO válido para este periodo: " & Periodo)
                     End If
                 End If
@@ -404,7 +403,7 @@ FIN:
 
                 ' B vouchers of type 16 or 17 must be dated 201904 or later.
                 If D608.NCF.Substring(0, 1).ToUpper = "B" AndAlso (Val(Mid(D608.NCF, 2, 2)) = 16 OrElse Val(Mid(D608.NCF, 2, 2)) = 17) Then
-                    If Val(Mid(D608.FECHA_NCF, 1, 6)) < 201904 Then
+                    If Val(Mid(D608.FECHA_NCF, 1, 6)) < vPeriodoInicioNCF16_17 Then
                         Msg("Detalle:Linea:" & plinea & " Fecha Comprobante (" & D608.FECHA_NCF & ") Debe ser una fecha válida mayor o igual al período 201904")
                     End If
                 End If

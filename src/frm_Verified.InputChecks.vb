@@ -112,7 +112,7 @@ Partial Public Class frm_Verified
         ' period, so the numeric comparison here sees a number. AndAlso keeps this comparison from
         ' running for other formats. For 607, the ITBIS, the amount and the file are required only
         ' for periods before 201805.
-        If Mid(Trim(cbFormato.Text), 1, 3) = 607 AndAlso txtPeriodo.Text < 201805 Then
+        If Mid(Trim(cbFormato.Text), 1, 3) = 607 AndAlso txtPeriodo.Text < PeriodoNuevoTipo Then
             If txtITBIFac.Text = "" Then
                 MsgBox("Debe digitar el ITBIS Facturado", MsgBoxStyle.Exclamation, strNombreProject)
                 txtITBIFac.Focus()
