@@ -341,7 +341,7 @@ Partial Public Class frm_Verified
                                 If Formato606.NCF.Substring(0, 1).ToUpper() = "B" Then
                                     ' For a "B" NCF the type is the two characters after the
                                     ' prefix, so "B0100000001" gives 1.
-                                    Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 2, 2)), Integer)
+                                    Formato606.TIPO_COMPROBANTE = Val(Mid(Formato606.NCF, 2, 2))
                                     If Not String.IsNullOrEmpty(Formato606.NCF_MODIFICADO) Then
                                         If ValidaNCF(strRncArchivo.Trim, Formato606.RNC.Trim, Formato606.NCF_MODIFICADO.Trim, 606, strMsgNCF, 1) = True Then
                                             Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & Replace(strMsgNCF, "NCF", "NCF MODIFICADO"))
@@ -425,7 +425,7 @@ Partial Public Class frm_Verified
                                         ' For an e-NCF the type also follows the prefix, so
                                         ' "E310000000001" gives 31. An e-NCF shorter than 13
                                         ' characters is reported.
-                                        Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 2, 2)), Integer)
+                                        Formato606.TIPO_COMPROBANTE = Val(Mid(Formato606.NCF, 2, 2))
 
                                         If Formato606.NCF.Length < 13 Then
                                             Msg("Detalle:" & "Linea: " & CStr(Me.plinea) & ":" & "Estructura de e-NCF no válido")
@@ -537,7 +537,7 @@ Partial Public Class frm_Verified
                                         ' For an NCF that starts with neither "B" nor "E", the
                                         ' voucher type is read from characters 9 and 10, not from
                                         ' characters 1 and 2.
-                                        Formato606.TIPO_COMPROBANTE = CType(Val(Mid(Formato606.NCF, 10, 2)), Integer)
+                                        Formato606.TIPO_COMPROBANTE = Val(Mid(Formato606.NCF, 10, 2))
 
                                         If (Formato606.NCF_MODIFICADO.Trim > "") Then
 
@@ -1102,7 +1102,7 @@ Partial Public Class frm_Verified
                 End If
 
                 'Monto Retencion Vs Monto Facturado
-                If Not String.IsNullOrEmpty(Formato606.MONTO_RETENCION_RENTA.ToString()) Then
+                If Not String.IsNullOrEmpty(Formato606.MONTO_RETENCION_RENTA) Then
 
                     ' The retention may never exceed the total invoiced, whatever its type.
                     If NumeroValido(Formato606.MONTO_RETENCION_RENTA, 12, False, False) = True Then

@@ -311,7 +311,7 @@ Partial Public Class frm_Verified
                         Msg("Detalle:Linea:" & plinea & " ITBIS Facturado:(" & FacDetails(7) & "), NO Puede ser Mayor que el 18 % del Monto Facturado (" & FacDetails(9) & ") ")
                     End If
                 End If
-                If String.IsNullOrEmpty(FacDetails(10).ToString()) = False Then
+                If String.IsNullOrEmpty(FacDetails(10)) = False Then
                     If NumeroValido(FacDetails(10), 12) Then
                         ' The income tax retention, when present, may not exceed the amount billed
                         ' on the same line.

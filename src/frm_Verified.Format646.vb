@@ -57,10 +57,10 @@ Partial Public Class frm_Verified
             Msg("Encabezado: La cantidad de campos en el encabezado no es el correcto, [" & Encabezado_Campo.Length & "] de [4]")
         Else
             'Extrayendo Campos
-            InfoCodigo = Encabezado_Campo(0).ToString.Trim
-            RncCedulaArchivo = Encabezado_Campo(1).ToString.Trim
-            Periodo_AAAAMM = Encabezado_Campo(2).ToString.Trim
-            TotalRegistros = Encabezado_Campo(3).ToString.Trim
+            InfoCodigo = Encabezado_Campo(0).Trim
+            RncCedulaArchivo = Encabezado_Campo(1).Trim
+            Periodo_AAAAMM = Encabezado_Campo(2).Trim
+            TotalRegistros = Encabezado_Campo(3).Trim
 
             If InfoCodigo <> "646" Then
                 Msg("Encabezado:Código Inf. en el Archivo:(" & InfoCodigo & "), No Corresponde al Selecionado -> 646")
@@ -181,7 +181,7 @@ Partial Public Class frm_Verified
                         Msg("Detalle:Linea: " & plinea & ": Tipo persona cliente: (" & Campo(1) & "), excedió la longitud límite de 2 caracteres")
                     End If
 
-                    If String.IsNullOrEmpty(Campo(2).ToString.Trim) Then
+                    If String.IsNullOrEmpty(Campo(2).Trim) Then
                         Msg("Detalle:Linea: " & plinea & ": Nombre de la persona cliente: (" & Campo(2) & ") es requerido y esta vacío")
                     End If
 
@@ -191,7 +191,7 @@ Partial Public Class frm_Verified
 
                     ' The pattern accepts capital letters, digits, spaces and the symbols it lists,
                     ' but no lowercase letters. An empty value fails because of the '+'.
-                    If Not ValidaAlfaNumerico_Mayuscula_Espacio(Campo(2).ToString.Trim) Then
+                    If Not ValidaAlfaNumerico_Mayuscula_Espacio(Campo(2).Trim) Then
                         Msg("Detalle:Linea: " & plinea & ": Nombre de la persona cliente: (" & Campo(2) & ") solo puede tener caracteres alfanuméricos, y las letras debe ir en mayúsculas")
                     End If
 

@@ -92,7 +92,7 @@ Partial Public Class frm_Verified
 
         If Not strm Is Nothing Then strm.Close()
         strm = OpenFileDialog1.OpenFile()
-        Me.txtpath.Text = OpenFileDialog1.FileName.ToString
+        Me.txtpath.Text = OpenFileDialog1.FileName
 
     End Sub
 
@@ -120,7 +120,7 @@ Partial Public Class frm_Verified
                 If blnValida_Delimited = True Then
                     Valida_606_DELIMITED(txtRnc.Text, txtPeriodo.Text, True, intCantErr, obj606) ''(Validación generando el archivo delimitado a partir de este período) 
                 Else
-                    SetText("Para este formato solo es permitido pre validar desde el período " & PeriodoNuevoTipo.ToString & " en adelante.", txtError)
+                    SetText("Para este formato solo es permitido pre validar desde el período " & PeriodoNuevoTipo & " en adelante.", txtError)
                 End If
             ElseIf intFormato = 607 Then    ''para el formato 607
                 If blnValida_Delimited = True Then
