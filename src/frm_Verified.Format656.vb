@@ -273,16 +273,16 @@ Partial Public Class frm_Verified
         Return partidas.Contains(partida)
     End Function
     ''' <summary>
-    ''' Lengths up to and including CANTIDAD pass; WaitResult is assigned only on success and keeps
+    ''' Lengths up to and including CANTIDAD pass; ValorAceptado is assigned only on success and keeps
     ''' its previous value otherwise.
     ''' </summary>
-    Private Function VALIDA_LENGTH(ByVal VALOR As String, ByVal CANTIDAD As Integer, ByRef WaitResult As String) As Boolean
+    Private Function VALIDA_LENGTH(ByVal VALOR As String, ByVal CANTIDAD As Integer, ByRef ValorAceptado As String) As Boolean
         Dim retval As Boolean = True
 
         If VALOR.Length > CANTIDAD Then
             retval = False
         Else
-            WaitResult = VALOR
+            ValorAceptado = VALOR
         End If
         Return retval
     End Function
