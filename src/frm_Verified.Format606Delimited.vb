@@ -53,7 +53,7 @@ Partial Public Class frm_Verified
         Dim strPeriodoArchivo As String = String.Empty
         Dim strCantidadReg As String = String.Empty
 
-        Dim DictenciasNCF As New SortedList()
+        Dim NCFsReportados As New SortedList()
         ' Vouchers dated before this date are held to the 16% ITBIS cap; later ones to 18%.
         Dim _FechaPrimerPeriodo As New Date(2013, 1, 1)
 
@@ -1188,7 +1188,7 @@ Partial Public Class frm_Verified
                     ' reported as a repeated voucher. The key is the trimmed RNC followed by the
                     ' upper-cased NCF, so "b0100000001" and "B0100000001" for the same RNC
                     ' collide.
-                    DictenciasNCF.Add(Formato606.RNC.Trim() & Formato606.NCF.ToUpper(), _
+                    NCFsReportados.Add(Formato606.RNC.Trim() & Formato606.NCF.ToUpper(), _
                         Formato606.RNC.Trim() & Formato606.NCF.ToUpper)
                 Catch ex As Exception
                     Msg("Detalle:" & "Linea:" & CStr(Me.plinea) & _
