@@ -23,10 +23,10 @@ Partial Public Class frm_Verified
 
         plinea = 0
 
-        Dim sr() As String
+        Dim Lineas() As String
         ' The whole file is read into memory. Index 0 is the header and every later line is a
         ' detail record.
-        sr = File.ReadAllLines(Trim(Me.txtpath.Text))
+        Lineas = File.ReadAllLines(Trim(Me.txtpath.Text))
         strPath = Me.txtpath.Text
 
         Dim Arr(20) As String
@@ -49,12 +49,12 @@ Partial Public Class frm_Verified
 
         _Msg.Append("0")
         CantidadErrores = 0
-        Call SetText(CStr(sr.Length), lblTotalR)
+        Call SetText(CStr(Lineas.Length), lblTotalR)
 
         ' RTrim keeps trailing spaces from affecting the length check, while strEncabezadoArchivo
         ' keeps the raw line.
-        Encabezado = RTrim(sr.FirstOrDefault())
-        strEncabezadoArchivo = sr.FirstOrDefault()
+        Encabezado = RTrim(Lineas.FirstOrDefault())
+        strEncabezadoArchivo = Lineas.FirstOrDefault()
 
         ' The header layout depends on the entered period. From 201501 on it is 48 characters with
         ' a yyyyMM period. Before that it is 46 characters with a yyyy year, so the count and
@@ -139,17 +139,17 @@ Partial Public Class frm_Verified
         hs1.Add("Control", "Control")
 
         ' The loop starts at 1 to skip the header. plinea counts the detail lines seen so far.
-        For pCont = 1 To sr.Length - 1
+        For pCont = 1 To Lineas.Length - 1
 
             plinea = plinea + 1
 
             ' plinea + 1 is shown because the file's line count includes the header. With 100 file
             ' lines, the last detail line gives plinea 99 and a 100% bar.
             Call SetText(CStr(plinea + 1), lblRegAct)
-            Call SetText(CStr(((plinea + 1) * 100) / sr.Length), pgBar)
-            Call SetText("Verificando Errores " & CInt((plinea * 100) / sr.Length) & "%", lblDetalleBarra)
+            Call SetText(CStr(((plinea + 1) * 100) / Lineas.Length), pgBar)
+            Call SetText("Verificando Errores " & CInt((plinea * 100) / Lineas.Length) & "%", lblDetalleBarra)
 
-            Linea = RTrim(sr(pCont))
+            Linea = RTrim(Lineas(pCont))
 
             ' A line of the wrong length is still counted in plinea, so it also counts toward the
             ' record-count check.
